@@ -164,7 +164,7 @@ Partial Class eLeave
                 dbltyDateDateAppTo = CDate(txtDateTo.Text).ToString(Session("dtFormat"))
                 ' The result is 0 when both dates fall on the same day, and it goes negative if To
                 ' comes before From.
-                NoOfDates = DateDiff(DateInterval.Day, dbltyDateDateAppFrom, dbltyDateDateAppTo, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                NoOfDates = DateDiff(DateInterval.Day, dbltyDateDateAppFrom, dbltyDateDateAppTo, VB.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                 ' Hours and minutes are compared as "HH:mm" strings. This works as a time
                 ' comparison only while the dropdown values stay two-digit, for example "08:00" >=
                 ' "08:00". The check only runs when From and To are the same day.
@@ -503,22 +503,5 @@ Partial Class eLeave
         ClientScript.RegisterStartupScript(Me.GetType(), "Show", "<script> $('#modFileLeave').modal('show');</script>")
 
     End Sub
-
-    ''' <summary>
-    ''' Every value is bound as a Unicode text input parameter, in the order of the question marks
-    ''' in the statement. Dates and booleans reach the procedure as their current-culture strings.
-    ''' </summary>
-    Private Function ExecuteCommand(ByVal sql As String, ByVal ParamArray values() As Object) As ADODB.Recordset
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = dbConn
-        cmd.CommandType = ADODB.CommandTypeEnum.adCmdText
-        cmd.CommandText = sql
-        For Each v As Object In values
-            Dim s As String = Convert.ToString(v)
-            ' Size is at least 1, so an empty string still gets a valid parameter length.
-            cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(s.Length, 1), s))
-        Next
-        Return cmd.Execute()
-    End Function
 
 End Class

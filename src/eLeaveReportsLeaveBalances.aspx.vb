@@ -1,4 +1,3 @@
-Imports System.String
 Imports System.Security.Cryptography
 Imports System.IO
 Imports System.Data.SqlClient
