@@ -52,7 +52,7 @@ load_db() { # (re)creates the eleave database from src/App_Data/*.sql
 
 start() {
   stop
-  rm -rf "$RUN"; mkdir -p "$RUN/mail"
+  rm -rf "$RUN"; mkdir -p "$RUN"/mail/{tmp,new,cur}
   # PostgreSQL, loaded from src/App_Data on each start
   mkdir -p "$RUN/pg" && chown postgres "$RUN" "$RUN/pg"
   su postgres -c "/usr/lib/postgresql/15/bin/initdb -D '$RUN/pg' -U postgres --auth=trust" >"$RUN/initdb.log"

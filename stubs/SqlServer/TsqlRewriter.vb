@@ -169,11 +169,13 @@ Friend Module TsqlRewriter
 
     ' CONVERT(type[(n)], value[, style]): the type goes to the schema's convert() as text, 'VARCHAR(10)'.
     Private Sub FixConvert(toks As List(Of Tok))
-        For i = 0 To toks.Count - 1
-            If Not toks(i).IsWord("CONVERT") Then Continue For
+        Dim i = -1
+        While i < toks.Count - 1
+            i += 1
+            If Not toks(i).IsWord("CONVERT") Then Continue While
             Dim p = NextSig(toks, i + 1)
             Dim t = If(p < 0, -1, NextSig(toks, p + 1))
-            If t < 0 OrElse Not toks(p).IsSym("(") OrElse toks(t).Kind <> TokKind.Word Then Continue For
+            If t < 0 OrElse Not toks(p).IsSym("(") OrElse toks(t).Kind <> TokKind.Word Then Continue While
             Dim last = t, nx = NextSig(toks, t + 1)
             If nx > 0 AndAlso toks(nx).IsSym("(") Then
                 last = nx
@@ -182,7 +184,7 @@ Friend Module TsqlRewriter
             Dim typ = Join(toks.GetRange(t, last - t + 1))
             toks.RemoveRange(t, last - t + 1)
             toks.Insert(t, New Tok(TokKind.Str, "'" & typ & "'"))
-        Next
+        End While
     End Sub
 
     Private Function NextSig(toks As List(Of Tok), from As Integer) As Integer
