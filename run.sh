@@ -9,6 +9,7 @@ ROOT=$PWD
 RUN=$ROOT/.run
 WEB_PORT=8080 FCGI_PORT=9000 PG_PORT=54320 SQL_PORT=14330 SMTP_PORT=2525
 export MONO_IOMAP=all
+ulimit -n 65536 2>/dev/null || true   # the code leaves many connections to the garbage collector
 
 install() {
   local need=()
@@ -56,7 +57,7 @@ start() {
   # PostgreSQL, loaded from src/App_Data on each start
   mkdir -p "$RUN/pg" && chown postgres "$RUN" "$RUN/pg"
   su postgres -c "/usr/lib/postgresql/15/bin/initdb -D '$RUN/pg' -U postgres --auth=trust" >"$RUN/initdb.log"
-  su postgres -c "/usr/lib/postgresql/15/bin/pg_ctl -D '$RUN/pg' -o '-p $PG_PORT -k $RUN -c listen_addresses=127.0.0.1' -l '$RUN/pg.log' -w start" >/dev/null
+  su postgres -c "/usr/lib/postgresql/15/bin/pg_ctl -D '$RUN/pg' -o '-p $PG_PORT -k $RUN -c listen_addresses=127.0.0.1 -c max_connections=500' -l '$RUN/pg.log' -w start" >/dev/null
   load_db
   # SQL Server stand-in, mail server, web server
   bg sqlserver dotnet stubs/SqlServer/bin/Release/net10.0/SqlServer.dll

@@ -821,7 +821,7 @@ Partial Class RepLeaveHistory
                 ' 150-character remark shows 100 characters and the ellipsis, and one of 100 or
                 ' fewer is copied unchanged. The trimmed length exceeding 100 means the raw text
                 ' is longer than 100, so Substring(0, 100) stays in range.
-                cell.Text = IIf(e.Row.Cells(gRemarks).Text.Trim.Length > 100, Trim(e.Row.Cells(gRemarks).Text.Substring(0, 100)) & "...", e.Row.Cells(gRemarks).Text)
+                cell.Text = If(e.Row.Cells(gRemarks).Text.Trim.Length > 100, Trim(e.Row.Cells(gRemarks).Text.Substring(0, 100)) & "...", e.Row.Cells(gRemarks).Text)
             End If
 
             cell = row.Cells(glblAuth)

@@ -103,9 +103,8 @@ Partial Class eLeave
                     lblerrDateTo.Visible = False
                 End If
 
-                ' This compares the two formatted strings character by character, so it orders
-                ' dates only as far as the dtFormat text sorts that way.
-                If CDate(txtDateFrom.Text).ToString(Session("dtFormat")) > CDate(txtDateTo.Text).ToString(Session("dtFormat")) Then
+                ' The two dates are compared as dates.
+                If CDate(txtDateFrom.Text) > CDate(txtDateTo.Text) Then
                     lblInvalidDateTo.Visible = True
                     lblInvalidDateTo.Style.Add("display", "inline")
                     btnSubmit.Enabled = False

@@ -144,7 +144,7 @@ Partial Class eLeave
 				DeleteFolderIfEmpty(strServerPath)
 				'/////---Remove File------------------------
 
-				strServerPath = Server.MapPath("js/UploadFiles/") & strBiocode & "\" & DataCollected.Fields("From").Value
+				strServerPath = Server.MapPath("js/UploadFiles/") & strBiocode & "\" & CDate(DataCollected.Fields("From").Value).ToString(Session("dtFormat"))
 
 				If Not Directory.Exists(strServerPath) Then
 					Directory.CreateDirectory(strServerPath)

@@ -221,7 +221,7 @@ Partial Class eLeave
                         Return False : Exit Function
                     End If
                 End With
-                eLeaveLogs("Cancelled ticket", Session("Biocode"), Trim(Me.txtFiledLeaveType.Text).ToUpper & " application of " & Session("Biocode").ToString & " was Cancelled. HRowID :  " & Session("intLeaveHID"))
+                eLeaveLogs("Cancelled ticket", Session("Biocode"), Trim(Me.txtFiledLeaveType.Text).ToUpper & " application of " & Session("Biocode").ToString & " was Cancelled. HRowID :  " & Me.ViewState("pRowID"))
             End If
 
             dbConn.CommitTrans()
@@ -245,7 +245,7 @@ Partial Class eLeave
             Dim cmdHoliday As New ADODB.Command
             cmdHoliday.ActiveConnection = dbConn
             cmdHoliday.CommandText = strSQL
-            cmdHoliday.Parameters.Append(cmdHoliday.CreateParameter("@pDate", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 50, CStr(dtFrom)))
+            cmdHoliday.Parameters.Append(cmdHoliday.CreateParameter("@pDate", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 50, Format(dtFrom, "MM/dd/yyyy")))
             rstData = cmdHoliday.Execute()
 
             If rstData.EOF Then

@@ -242,7 +242,7 @@ Partial Public Class eLeave
     Protected Sub grdLeave_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles grdLeave.Sorting
         Try
             Dim SortExpr As String = "[" & e.SortExpression & "]"
-            Session("SortExpr") = "[" & e.SortExpression & "]"
+            Session("SortExpr") = e.SortExpression
             ViewState("SortExpression") = SortExpr
             If GridViewSortDirection = SortDirection.Ascending Then
                 GridViewSortDirection = SortDirection.Descending
@@ -468,7 +468,7 @@ Partial Public Class eLeave
                 NetCred.Password = Session("MailPass").ToString
                 Dim sendMail As New System.Net.Mail.SmtpClient
                 sendMail = New System.Net.Mail.SmtpClient(Session("EmailSVR").ToString)
-                sendMail.UseDefaultCredentials = True
+                sendMail.UseDefaultCredentials = False
                 sendMail.Credentials = NetCred
                 sendMail.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
                 'ports assigned

@@ -104,7 +104,7 @@ Partial Public Class eLeave
     Protected WithEvents lblCancelRemarks As Global.System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents btnCancelLeave As Global.System.Web.UI.WebControls.Button
     Protected WithEvents btnClose As Global.System.Web.UI.WebControls.Button
-    Protected WithEvents form As Global.System.Web.UI.HtmlControls.HtmlForm
+    Protected form As Global.System.Web.UI.HtmlControls.HtmlForm
 
     ''' <summary>
     ''' String fields start as Nothing, not an empty string, until code assigns them.

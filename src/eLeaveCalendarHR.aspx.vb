@@ -909,8 +909,8 @@ Partial Public Class eLeaveCalendarHR
 
 
             row.Cells(6).Text = CDate(row.Cells(6).Text).ToString("MMMM dd, yyyy HH:mm")
-            row.Cells(8).Text = CDate(row.Cells(6).Text).ToString("MMMM dd, yyyy")
-            row.Cells(10).Text = CDate(row.Cells(6).Text).ToString("MMMM dd, yyyy")
+            row.Cells(8).Text = CDate(row.Cells(8).Text).ToString("MMMM dd, yyyy")
+            row.Cells(10).Text = CDate(row.Cells(10).Text).ToString("MMMM dd, yyyy")
 
         End If
 

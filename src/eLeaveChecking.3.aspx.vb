@@ -10,9 +10,9 @@ Partial Class eLeaveChecking
         ' The "Select$" postback argument raises the grid's own select command for the clicked
         ' row.
         If row.RowType = DataControlRowType.DataRow Or row.RowType = DataControlRowType.Header Then
-            ' The header row gets the same click handler and hidden cells as the data rows, so
+            ' The header row gets the same hidden cells as the data rows (not the click handler), so
             ' header cells stay lined up with the data cells below them.
-            row.Attributes("onclick") = Page.ClientScript.GetPostBackClientHyperlink(grdLeave, "Select$" & e.Row.RowIndex)
+            If row.RowType = DataControlRowType.DataRow Then row.Attributes("onclick") = Page.ClientScript.GetPostBackClientHyperlink(grdLeave, "Select$" & e.Row.RowIndex)
             row.Attributes("style") = "cursor:pointer"
             row.ToolTip = "Click to show other details."
 

@@ -696,6 +696,6 @@ Partial Public Class eLeaveChecking
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents form As Global.System.Web.UI.HtmlControls.HtmlForm
+    Protected form As Global.System.Web.UI.HtmlControls.HtmlForm
 
 End Class

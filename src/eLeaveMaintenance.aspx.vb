@@ -453,7 +453,7 @@ Public Class eLeaveMaintenance
 
             strTemp = "EXEC sp_Maintenance_Display '" & SqlText(Trim(cmbEmployees.SelectedValue)) & "', " & Session("EMLL") & ""
             recordSet = dbConn.Execute(strTemp)
-            dataAdapterOle.Fill(dataTable, recordSet)
+            For i As Integer = 0 To recordSet.Fields.Count - 1 : dataTable.Columns.Add(recordSet.Fields(i).Name) : Next
 
             sqlCmd.CommandText = strTemp
             sqlCmd.CommandType = CommandType.Text
@@ -742,7 +742,7 @@ Public Class eLeaveMaintenance
                     lblFullName.Text = .Cells(gFullName).Text
                     If Session("EMLL") = 1 Then
                         txtEMLL.Text = .Cells(gEMLL).Text
-                        txtCutOff.Text = .Cells(gCutOff).Text
+                        txtCutOff.Text = Server.HtmlDecode(.Cells(gCutOff).Text).Trim()
 
                         dvLeaveSetting.Visible = False
                         dvEMLL.Visible = True
@@ -753,9 +753,7 @@ Public Class eLeaveMaintenance
                         txtML.Text = .Cells(gSettingML).Text
                         txtPL.Text = .Cells(gSettingPL).Text
                         txtSPL.Text = .Cells(gSettingSPL).Text
-                        If cbSPLAllowed.Checked = True Then
-                            txtSPLValidity.Text = CDate(grdLeave.SelectedRow.Cells(gSettingSPLValidity).Text).ToString(Session("dtFormat2"))
-                        End If
+                        txtSPLValidity.Text = If(IsDate(.Cells(gSettingSPLValidity).Text), CDate(.Cells(gSettingSPLValidity).Text).ToString(Session("dtFormat2")), "")
                         txtMCW.Text = .Cells(gSettingMCW).Text
                         Session("EMLLCredits") = .Cells(gSettingEMLL).Text
                         Session("EMLLCutOff") = .Cells(gSettingCutOff).Text
@@ -801,6 +799,7 @@ Public Class eLeaveMaintenance
 
                         rsCheck.MoveNext()
                     Loop
+                    cbVLAllowed.Checked = dvVL.Visible : cbSLAllowed.Checked = dvSL.Visible : cbMLAllowed.Checked = dvML.Visible : cbPLAllowed.Checked = dvPL.Visible : cbMCWAllowed.Checked = dvMCW.Visible
 
                     ClientScript.RegisterStartupScript(Me.[GetType](), "modDetailsFiledLeave", "<script> $('#modUpdateRecord').modal('show');</script>")
 

@@ -52,7 +52,8 @@ RETURNS TABLE (LeaveCode varchar, LeaveDesc varchar) LANGUAGE sql STABLE AS $$
   WHERE (l.LeaveCode = 'VL' AND b.blnVL) OR (l.LeaveCode = 'SL' AND b.blnSL) OR (l.LeaveCode = 'ML' AND b.blnML)
      OR (l.LeaveCode = 'PL' AND b.blnPL) OR (l.LeaveCode = 'SPL' AND b.blnSPL) OR (l.LeaveCode = 'MCW' AND b.blnMCW)
      OR (l.LeaveCode = 'EMLL' AND b.EMLL > 0) OR l.LeaveCode = 'UT'
-  ORDER BY l.LeaveCode
+  UNION SELECT LeaveCode, LeaveDesc FROM Leave WHERE trim(pEmpCode) = ''   -- '' (the leave history filter): every type
+  ORDER BY LeaveCode
 $$;
 
 CREATE FUNCTION fn_Holidays()
