@@ -72,34 +72,9 @@ Public Class FilingTests
         Return Not Regex.Match(b.Html, "<input[^>]*id=""btnSubmit""[^>]*>").Value.Contains("disabled")
     End Function
 
-    ''' <summary>
-    ''' Posts the form as a browser does with multipart/form-data: file inputs with no file chosen go as empty file parts
-    ''' (filename=""), which Site's PostFiles cannot send. files: field to (file name, bytes).
-    ''' </summary>
     Private Shared Sub PostForm(b As Browser, submit As String, values As Dictionary(Of String, String),
                                 Optional files As Dictionary(Of String, Tuple(Of String, Byte())) = Nothing)
-        Dim form = b.FormValues()
-        For Each kv In values
-            form(b.FullName(kv.Key)) = kv.Value
-        Next
-        form("__EVENTTARGET") = "" : form("__EVENTARGUMENT") = ""
-        form(b.FullName(submit)) = "x"
-        Dim content As New MultipartFormDataContent
-        For Each kv In form
-            content.Add(New StringContent(kv.Value), kv.Key)
-        Next
-        For Each name In {"fleUpload", "SignatureUploader"}
-            Dim f As Tuple(Of String, Byte()) = Nothing
-            If files Is Nothing OrElse Not files.TryGetValue(name, f) Then f = Tuple.Create("", Array.Empty(Of Byte)())
-            Dim part As New ByteArrayContent(f.Item2)
-            part.Headers.ContentDisposition = New Headers.ContentDispositionHeaderValue("form-data") With {.Name = """" & name & """", .FileName = """" & f.Item1 & """"}
-            part.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/octet-stream")
-            content.Add(part)
-        Next
-        Dim client = CType(GetType(Browser).GetField("client", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(b), HttpClient)
-        Dim response = client.PostAsync(b.Url, content).Result
-        b.Url = response.RequestMessage.RequestUri
-        b.Html = response.Content.ReadAsStringAsync().Result
+        b.PostFiles(submit, If(files, New Dictionary(Of String, Tuple(Of String, Byte()))), values)
     End Sub
 
     ''' <summary>A drawn signature as the pad gives it: bare base64 of a PNG over 2483 bytes.</summary>

@@ -47,7 +47,8 @@ Public Class Browser
         Return Send(client.PostAsync(target, New FormUrlEncodedContent(form)).Result)
     End Function
 
-    ''' <summary>Posts the form with files, as multipart/form-data. files: field name to (file name, bytes).</summary>
+    ''' <summary>Posts the form as multipart/form-data, as a browser does: every file input goes, those with no file
+    ''' chosen as an empty part. files: field name to (file name, bytes).</summary>
     Public Function PostFiles(submit As String, files As Dictionary(Of String, Tuple(Of String, Byte())),
                               Optional values As Dictionary(Of String, String) = Nothing) As String
         Dim form = FormValues()
@@ -62,8 +63,15 @@ Public Class Browser
         For Each kv In form
             content.Add(New StringContent(kv.Value), kv.Key)
         Next
-        For Each kv In files
-            content.Add(New ByteArrayContent(kv.Value.Item2), FullName(kv.Key), kv.Value.Item1)
+        Dim chosen = files.ToDictionary(Function(kv) FullName(kv.Key), Function(kv) kv.Value)
+        For Each m As Match In Regex.Matches(Html, "<input\b[^>]*type=""file""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name = Attr(m.Value, "name"), f As Tuple(Of String, Byte()) = Nothing
+            If name = "" Then Continue For
+            If Not chosen.TryGetValue(name, f) Then f = Tuple.Create("", Array.Empty(Of Byte)())
+            Dim part As New ByteArrayContent(f.Item2)
+            part.Headers.ContentDisposition = New Headers.ContentDispositionHeaderValue("form-data") With {.Name = """" & name & """", .FileName = """" & f.Item1 & """"}
+            part.Headers.ContentType = New Headers.MediaTypeHeaderValue("application/octet-stream")
+            content.Add(part)
         Next
         Return Send(client.PostAsync(Url, content).Result)
     End Function
