@@ -114,7 +114,7 @@ Public Class ReportTests
         Assert.Equal("05/11/2032", Assert.Single(g.Rows).Cells(2))
 
         ' Download: every row, with the full remarks.
-        b.Post("", Nothing, "cmdDownload") : IO.File.WriteAllText("/tmp/rep/dl.html", b.Html)
+        b.Post("", Nothing, "cmdDownload")
         g = Grid(b.Html, "grdLeave")
         Assert.Equal(11, g.Rows.Count)
         Assert.Contains("Full Remarks", g.Head) : Assert.DoesNotContain("Remarks", g.Head)
