@@ -297,7 +297,7 @@ Partial Class eLeaveChecking
                         ' now are the body and second paragraph rewritten for the officers, so
                         ' moving this above the employee's MailMessenger call would send the
                         ' officer wording to the employee.
-                        lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please communicate compliance or action to HRDAO thru email at <a href='mailto:hrd@hr-office.example'>hrd@hr-office.example</a>.", "")
+                        lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please communicate compliance or action to HRDAO thru email at <a href='hrd@hr-office.example'>hrd@hr-office.example</a>.", "")
                         lblBody.Text = "The leave application of " & vToMail & " has been tagged as <span style='font-family: Calibri; font-size: 11pt; font-weight:bold'>" & Trim(cmbHRStatus.SelectedItem.Text.ToUpper) & "</span> by HRDAO. Details are as follows:"
 
 
