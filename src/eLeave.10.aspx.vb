@@ -466,9 +466,9 @@ Partial Class eLeave
                     Exit Try
                 Else
                     lblerrReason.Visible = False
-                    ' This runs after the balance check above, so it decides the final submit
-                    ' state, apart from the SL rule below.
-                    btnSubmit.Enabled = True
+                    ' This runs after the balance check above, so a short balance keeps submit
+                    ' disabled, and so does the SL rule below.
+                    btnSubmit.Enabled = Not lblNoRemainingBalance.Visible
 
                     If drpTypesOfLeaves.SelectedValue = "SL" Then
 
@@ -477,7 +477,7 @@ Partial Class eLeave
                         ' with 0, or 1 with 1, disables it.
                         If (lblDeductible.Text > 0 And lblLeaveConsumed.Text = 0) Or (lblDeductible.Text = 0 And lblLeaveConsumed.Text > 0) Then
 
-                            btnSubmit.Enabled = True
+                            btnSubmit.Enabled = Not lblNoRemainingBalance.Visible
 
                         Else
                             btnSubmit.Enabled = False

@@ -151,6 +151,7 @@ Partial Public Class eLeave
             End Select
             rsData.MoveNext()
         Next
+        conn.Close()
     End Sub
 
     Private Sub LoadHoursMin()
@@ -222,6 +223,7 @@ Partial Public Class eLeave
         Dim dtTo As String = ""
         Dim dir As String = ""
         Dim sizeString As String = ""
+        Dim savedFiles As New List(Of String)
 
         Dim rs As New ADODB.Recordset
         Dim strSQL As String = ""
@@ -276,10 +278,12 @@ Partial Public Class eLeave
                                     .Parameters("@pTo").Value = GetLeaveDate(dtFrom, dtTo, True)
                                     .Execute()
                                     sErr = .Parameters("@pErrMsg").Value & ""
-                                    ' A non-empty @pErrMsg rolls back the whole transaction and
-                                    ' exits before the grid refresh and modal below.
+                                    ' A non-empty @pErrMsg rolls back the whole transaction, removes
+                                    ' the files this request saved, and exits before the grid
+                                    ' refresh and modal below.
                                     If Trim(sErr & "") <> "" Then
                                         dbConn.RollbackTrans()
+                                        For Each savedFile As String In savedFiles : System.IO.File.Delete(savedFile) : Next
                                         SendAlert("Error", sErr, "warning")
                                         Exit Sub
                                     End If
@@ -290,6 +294,7 @@ Partial Public Class eLeave
                                 End If
 
                                 PostedFile.SaveAs(dir & "\" & filename)
+                                savedFiles.Add(dir & "\" & filename)
                             Else
                                 lblUploadedFile.Visible = True
                             End If
@@ -370,7 +375,7 @@ Partial Public Class eLeave
                 ' Hidden cells still carry their text. Cells 2, 8 and 4 give the folder, start
                 ' date and file name of the stored upload. The date must use the same
                 ' Session("dtFormat") as at upload time.
-                e.Row.Cells(0).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(e.Row.Cells(2).Text) & "" & "" & "/" & CDate(e.Row.Cells(8).Text).ToString(Session("dtFormat")) & "" & "/" & Trim(e.Row.Cells(4).Text) & "" & "');return false")
+                e.Row.Cells(0).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(e.Row.Cells(2).Text) & "" & "" & "/" & CDate(e.Row.Cells(8).Text).ToString(Session("dtFormat")) & "" & "/" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(e.Row.Cells(4).Text))) & "" & "');return false")
             End If
         Catch ex As Exception
             CatchErrors()

@@ -37,27 +37,33 @@ Partial Class eLeave
 		strServerPath = Server.MapPath("js/UploadFiles/") & strBiocode
 
 		dbConn.BeginTrans()
+		Try
+			' Placeholders are positional: LeaveDateFrom fills two of them, matching the call in
+			' LoadGrdDetails3, which passes 1 instead of 0 in the third slot.
+			DataCollected = ExecuteCommand("EXEC sp_UploadFiles ?, ?, 0, ?, ?, ?", strBiocode, LeaveDateFrom, LeaveDateFrom, LeaveDateTo, CtrlID)
+			If Not DataCollected.EOF Then
+				'////------Remove file from folder----------------------------
+				DeleteFolderIfEmpty(strServerPath)
+				' Files live under UploadFiles\<Biocode>\<LeaveDateFrom>, and the date part is
+				' formatted with Session("dtFormat"), so changing that format stops this path from
+				' reaching folders made under the old one.
+				strServerPath = Server.MapPath("js/UploadFiles/") & strBiocode & "\" & LeaveDateFrom
+				FName = Trim(strServerPath & "\" & DataCollected.Fields("FileName").Value) & ""
 
-		' Placeholders are positional: LeaveDateFrom fills two of them, matching the call in
-		' LoadGrdDetails3, which passes 1 instead of 0 in the third slot.
-		DataCollected = ExecuteCommand("EXEC sp_UploadFiles ?, ?, 0, ?, ?, ?", strBiocode, LeaveDateFrom, LeaveDateFrom, LeaveDateTo, CtrlID)
-		If Not DataCollected.EOF Then
-			'////------Remove file from folder----------------------------
-			DeleteFolderIfEmpty(strServerPath)
-			' Files live under UploadFiles\<Biocode>\<LeaveDateFrom>, and the date part is
-			' formatted with Session("dtFormat"), so changing that format stops this path from
-			' reaching folders made under the old one.
-			strServerPath = Server.MapPath("js/UploadFiles/") & strBiocode & "\" & LeaveDateFrom
-			FName = Trim(strServerPath & "\" & DataCollected.Fields("FileName").Value) & ""
+				If File.Exists(FName) Then File.Delete(FName)
+				'////------Remove file from folder----------------------------
 
-			If File.Exists(FName) Then File.Delete(FName)
-			'////------Remove file from folder----------------------------
+				DataCollected = ExecuteCommand("EXEC sp_UploadFiles_Delete ?, ?", CtrlID, strBiocode)
+				dbConn.CommitTrans()
 
-			DataCollected = ExecuteCommand("EXEC sp_UploadFiles_Delete ?, ?", CtrlID, strBiocode)
-			dbConn.CommitTrans()
-
-			LoadGrdDetails3(LeaveDateFrom, LeaveDateTo, grdAttachment)
-		End If
+				LoadGrdDetails3(LeaveDateFrom, LeaveDateTo, grdAttachment)
+			Else
+				dbConn.RollbackTrans()
+			End If
+		Catch ex As Exception
+			dbConn.RollbackTrans()
+			CatchErrors()
+		End Try
 		' The modal is reopened whether or not a row was found, because the postback closes it.
 		ClientScript.RegisterStartupScript(Me.GetType, "Show", "<script> $('#modFileLeave').modal('show');</script>")
 	End Sub
@@ -160,7 +166,7 @@ Partial Class eLeave
 			End If
 
 		Catch ex As Exception
-
+			CatchErrors()
 		End Try
 	End Sub
 	''' <summary>
@@ -305,7 +311,8 @@ Partial Class eLeave
 				lblReqSignFileUpload.Visible = False
 			End If
 		Catch ex As Exception
-
+			lblReqSignFileUpload.Visible = True
+			CatchErrors()
 		End Try
 	End Sub
 	Private Function ExecuteCommand(ByVal sql As String, ByVal ParamArray values() As Object) As ADODB.Recordset

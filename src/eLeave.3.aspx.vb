@@ -212,6 +212,8 @@ Partial Public Class eLeave
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -294,6 +296,7 @@ Partial Public Class eLeave
                     ' as loaded and left untouched, so the current selection survives.
                     If drpReason.Items.Item(i).Text = reasonTable.Rows(i)("Reason").ToString() Then
                         reader.Close()
+                        conn.Close()
                         Exit Sub
                     End If
                 Next
@@ -304,6 +307,7 @@ Partial Public Class eLeave
             Next
         End If
         reader.Close()
+        conn.Close()
     End Sub
 
     Private Sub LoadDropDowns()
@@ -443,6 +447,7 @@ Partial Public Class eLeave
             End If
 
             reader.Close()
+            conn.Close()
             rsSuperiorList.Close()
             rsSuperiorList = Nothing
         End If

@@ -119,6 +119,7 @@ Partial Class eLeave
                     "As EmpName, EmailAdd From fn_Employees () Where biocode = ?"
 
                 ' The superior code is matched against biocode, not EmpCode.
+                rs.Close()
                 rs = ExecuteWithParam(sqlstr, gSuprCode)
 
                 ' With no matching supervisor row, gSuprName and gSuprEmail stay Nothing, and the
@@ -133,6 +134,7 @@ Partial Class eLeave
             ' The balance is looked up by Session("Biocode"). Only when that returns no row is the
             ' EmpCode-based balance used below.
             sqlstr = "EXEC [sp_BalanceStatus] ?"
+            rs.Close()
             rs = ExecuteWithParam(sqlstr, Session("Biocode"))
 
 
@@ -176,6 +178,7 @@ Partial Class eLeave
                 ' With no row here either, the balance labels keep whatever text they already had.
                 sqlstr = "Select * from fn_LeaveBalanceComplete(?) where stat = 'BAL'"
 
+                rs.Close()
                 rs = ExecuteWithParam(sqlstr, Session("EmpCode").ToString)
 
                 If Not rs.EOF Then
@@ -208,6 +211,7 @@ Partial Class eLeave
             End If
 
             sqlstr = "EXEC sp_GetLeaveCodes ?"
+            rs.Close()
             rs = ExecuteWithParam(sqlstr, Session("EmpCode").ToString)
 
             ' Only ML, PL, SPL, EMLL and MCW are handled, and they are only ever shown here, never
@@ -264,7 +268,6 @@ Partial Class eLeave
                 rs.MoveNext()
             End While
 
-            fleUpload = New FileUpload
             fleUpload.Visible = True
 
             lblFileUploaded.Text = ""
@@ -272,7 +275,6 @@ Partial Class eLeave
             ' to the next submission.
             Session("FileUpload1") = Nothing
 
-            fleUpload.Dispose()
             lblerrFileUpload.Visible = False
             lblerrDateFrom.Visible = False
             lblerrDateTo.Visible = False
@@ -338,13 +340,13 @@ Partial Class eLeave
     End Function
 
     ''' <summary>
-    ''' Title, Msg and ICN are placed inside single-quoted script literals unchanged, so they must
-    ''' not contain an apostrophe, a backslash or a line break. SendAlertJS must exist on the page.
+    ''' Title, Msg and ICN are placed inside single-quoted script literals, each JavaScript-encoded.
+    ''' SendAlertJS must exist on the page.
     ''' </summary>
     Protected Sub SendAlert(ByVal Title As String, ByVal Msg As String, Optional ByVal ICN As String = "warning")
         ' The fixed key "alert" means only the first alert registered in a request is rendered;
         ' later calls in the same request are dropped.
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "alert", "SendAlertJS('" & Title & "','" & Msg & "','" & ICN & "');", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "alert", "SendAlertJS('" & HttpUtility.JavaScriptStringEncode(Title) & "','" & HttpUtility.JavaScriptStringEncode(Msg) & "','" & HttpUtility.JavaScriptStringEncode(ICN) & "');", True)
     End Sub
 
 

@@ -119,10 +119,14 @@ Partial Public Class eLeave
             rsTemp = cmdWorkDays.Execute()
 
             ' For Each walks every element of the 2D array GetRows returns, so every field of
-            ' every row is added. The procedure is expected to return one column of dates.
-            For Each DateHolder In rsTemp.GetRows
-                WorkDays.Add(Trim(DateHolder))
-            Next
+            ' every row is added. The procedure is expected to return one column of dates; with
+            ' no rows there are no work days.
+            If Not rsTemp.EOF Then
+                For Each DateHolder In rsTemp.GetRows
+                    WorkDays.Add(Trim(DateHolder))
+                Next
+            End If
+            rsTemp.Close()
             ' Header texts, grid, drop-downs and initial state are set only on the first request.
             ' ArrHeaderText is therefore filled only then.
             If Not IsPostBack Then
@@ -290,6 +294,13 @@ Partial Public Class eLeave
             CatchErrors()
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ObjectStateEnum.adStateOpen Then dbConn.Close()
     End Sub
 
     ''' <summary>

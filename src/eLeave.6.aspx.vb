@@ -24,11 +24,11 @@ Partial Public Class eLeave
 
 #Region "Methods"
     Private Sub SendPanelToEmail()
+        Dim rs As ADODB.Recordset = Nothing
 
         Try
             Dim crRow As DataRow = Nothing
             Dim dt, dtCancel As New DataTable
-            Dim rs As ADODB.Recordset
             Dim query As String
             Dim entityLName As String
 
@@ -120,6 +120,7 @@ Partial Public Class eLeave
                 If ViewState("CancelHeader") Then
                     ' CInt forces the row id to a number before it goes into the query text.
                     query = "SELECT * FROM [dbo].fn_ViewLeaveDetail () WHERE LeaveHID = " & CInt(ViewState("pRowID").ToString)
+                    rs.Close()
                     rs = dbConn.Execute(query)
 
                     If Not rs.EOF Then
@@ -212,6 +213,7 @@ Partial Public Class eLeave
             rs.Close()
             rs = Nothing
         Catch ex As Exception
+            If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             CatchErrors()
         End Try
 
@@ -236,7 +238,7 @@ Partial Public Class eLeave
                 dateFrom = dateFrom.AddDays(1)
             End While
             If numberOfWorkingDays = 0 Then
-                result = dateFrom.ToString("MMM dd, yyyy")
+                result = CDate(txtFiledDateFrom.Text).ToString("MMM dd, yyyy")
             Else
                 result = CDate(txtFiledDateFrom.Text).ToString("MMM dd, yyyy") & " to " & CDate(txtFiledDateTo.Text).ToString("MMM dd, yyyy")
             End If
@@ -262,6 +264,7 @@ Partial Public Class eLeave
 
                 result = dateFrom.ToString("MMM dd, yyyy") & " to " & dateTo.ToString("MMM dd, yyyy")
             End If
+            oCmd.Close()
         Else
             Dim dtFrom As TextBox = txtDateFrom
             Dim dtTo As TextBox = txtDateTo

@@ -61,17 +61,19 @@ Partial Class eLeave
                     Else
                         ' Start and end times are checked only for SL and UT.
                         If drpTypesOfLeaves.SelectedValue = "SL" Or drpTypesOfLeaves.SelectedValue = "UT" Then
-                            ' Both parts must be empty to show the label. If only one is empty,
-                            ' the IsTime check below fails and no message is shown.
+                            ' An empty or invalid time, including one with only the hour or only
+                            ' the minutes chosen, shows the label of its side.
                             If drpFHours.SelectedValue = "" And drpFMinutes.SelectedValue = "" Then
                                 lblInvalidTimeFrom.Visible = True
                                 CheckFields = False
                             ElseIf Not IsTime(drpFHours.SelectedValue & ":" & drpFMinutes.SelectedValue) Then
+                                lblInvalidTimeFrom.Visible = True
                                 CheckFields = False
                             ElseIf drpTHours.SelectedValue = "" And drpTMinutes.SelectedValue = "" Then
                                 lblerrTimeTo.Visible = True
                                 CheckFields = False
                             ElseIf Not IsTime(drpTHours.SelectedValue & ":" & drpTMinutes.SelectedValue) Then
+                                lblerrTimeTo.Visible = True
                                 CheckFields = False
                             End If
                         End If
@@ -97,6 +99,7 @@ Partial Class eLeave
                 ClientScript.RegisterStartupScript(Me.GetType(), "ShowHideAttach", "<script> ShowHideAttach('" & drpTypesOfLeaves.SelectedItem.Text & "');</script>")
             End If
         Catch ex As Exception
+            CheckFields = False
             CatchErrors()
         End Try
     End Function
@@ -150,18 +153,17 @@ Partial Class eLeave
                 date2 = CDate(DateTo)
 
                 ' Counts days from the start date up to, but not including, DateTo, and only those
-                ' whose English weekday name (for example "Monday") is in WorkDays. With Mon–Fri
-                ' work days, Monday to Thursday counts 3.
+                ' whose English weekday name (for example "Monday") is in WorkDays and that are not
+                ' holidays. With Mon–Fri work days, Monday to Thursday counts 3.
                 While date1 <> date2
                     If Not WorkDays.Contains(date1.DayOfWeek.ToString) Then
                     Else
                         rs = dbConn.Execute("SELECT RowID From fn_Holidays () WHERE CONVERT(VARCHAR(10), HolidayDate, 101) = '" & Format(date1, "MM/dd/yyyy") & "'")
 
-                        If Not rs.EOF And date1 > date2 Then
-                            Exit While
-
+                        If rs.EOF Then
+                            xDays += 1
                         End If
-                        xDays += 1
+                        rs.Close()
                     End If
 
                     ' date1 only moves forward, so when DateTo is before the start date this ends

@@ -30,6 +30,7 @@ Partial Class eLeave
                 If strExtension.ToLower <> ".png" And SignatureUploader.HasFile Then
                     lblInvalidSignExtension.Visible = True
                     lblLimitSignFileUpload.Visible = False
+                    dbConn.RollbackTrans()
                     Return False : Exit Function
                 Else
                     lblInvalidSignExtension.Visible = False
@@ -39,6 +40,7 @@ Partial Class eLeave
                 If sizeImage > dTwoMB And SignatureUploader.HasFile Then
                     lblInvalidSignExtension.Visible = False
                     lblLimitSignFileUpload.Visible = True
+                    dbConn.RollbackTrans()
                     Return False : Exit Function
                 Else
                     lblInvalidSignExtension.Visible = False
@@ -50,21 +52,23 @@ Partial Class eLeave
                 With mcommInsert
                     Dim strFilePath As String = ""
 
-                    If fleUpload.HasFile Then
+                    ' Only the file's own name is kept, and only the types the attachment upload takes (.jpg, .pdf).
+                    If fleUpload.HasFile AndAlso (Path.GetExtension(fleUpload.FileName).ToLower = ".jpg" Or Path.GetExtension(fleUpload.FileName).ToLower = ".pdf") Then
+                        Dim strFileName As String = Path.GetFileName(fleUpload.FileName)
                         Dim strSaveLocation As String
                         strSaveLocation = Server.MapPath("js/LeaveAttachments/" & Session("EmpCode"))
                         System.IO.Directory.CreateDirectory(strSaveLocation)
 
-                        If System.IO.File.Exists(strSaveLocation + "\" + fleUpload.FileName) Then
+                        If System.IO.File.Exists(strSaveLocation + "\" + strFileName) Then
                             Dim indexNum As Integer = 1
                             Dim exists As Boolean = False
 
                             While Not exists
-                                If Not System.IO.File.Exists(strSaveLocation + "\(" & CStr(indexNum) & ") " + fleUpload.FileName) Then
+                                If Not System.IO.File.Exists(strSaveLocation + "\(" & CStr(indexNum) & ") " + strFileName) Then
 
-                                    Me.fleUpload.SaveAs(strSaveLocation & "/(" & CStr(indexNum) & ") " + Me.fleUpload.FileName)
+                                    Me.fleUpload.SaveAs(strSaveLocation & "/(" & CStr(indexNum) & ") " + strFileName)
 
-                                    strFilePath = "(" + CStr(indexNum) + ") " + Me.fleUpload.FileName
+                                    strFilePath = "(" + CStr(indexNum) + ") " + strFileName
                                     exists = True
 
                                 Else
@@ -73,8 +77,8 @@ Partial Class eLeave
                             End While
 
                         Else
-                            Me.fleUpload.SaveAs(strSaveLocation & "/" & Me.fleUpload.FileName)
-                            strFilePath = Me.fleUpload.FileName
+                            Me.fleUpload.SaveAs(strSaveLocation & "/" & strFileName)
+                            strFilePath = strFileName
                         End If
                     End If
 
@@ -249,8 +253,10 @@ Partial Class eLeave
             rstData = cmdHoliday.Execute()
 
             If rstData.EOF Then
+                rstData.Close()
                 Return False : Exit Function
             Else
+                rstData.Close()
                 Return True : Exit Function
             End If
         Catch ex As Exception
@@ -355,7 +361,7 @@ Partial Class eLeave
             Dim datefiled As String
 
             datefiled = Format(CDate(Me.txtFiledDateFrom.Text), Session("dtFormat"))
-            Dim attachment As String = Trim(row.Cells(4).Text) & ""
+            Dim attachment As String = HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(row.Cells(4).Text))) & ""
             Dim filetype As String = Trim(row.Cells(2).Text) & ""
 
             Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "GetPDFFile('js/UploadFiles/" + filetype + "/" + datefiled + "/" + attachment + "');", True)

@@ -181,6 +181,7 @@ Partial Public Class eLeave
                         dvApprovedSignatures.Visible = False
                     End If
                 End If
+                rsRSign.Close()
 
             Catch ex As Exception
 
@@ -193,6 +194,7 @@ Partial Public Class eLeave
             Else
                 'check pag pwede pa macancel
                 sSQL = "EXEC sp_CutOff_LeaveCancellation '" & Replace(Session("intLeaveHID") & "", "'", "''") & "'"
+                rsR.Close()
                 rsR = dbConn.Execute(sSQL)
                 ' If the cut-off procedure returns no row, the cancel link and the message keep
                 ' their previous state.
@@ -201,6 +203,7 @@ Partial Public Class eLeave
                     LinkCancel.Enabled = rsR.Fields("BtnDisplay").Value
                 End If
             End If
+            rsR.Close()
             dbConn.CommitTrans()
 
 
@@ -466,7 +469,7 @@ Partial Public Class eLeave
                 Dim NetCred As New System.Net.NetworkCredential()
                 NetCred.UserName = Session("MailFrom").ToString
                 NetCred.Password = Session("MailPass").ToString
-                Dim sendMail As New System.Net.Mail.SmtpClient
+                Dim sendMail As System.Net.Mail.SmtpClient
                 sendMail = New System.Net.Mail.SmtpClient(Session("EmailSVR").ToString)
                 sendMail.UseDefaultCredentials = False
                 sendMail.Credentials = NetCred
@@ -498,6 +501,8 @@ Partial Public Class eLeave
                         End Try
                     End If
                 Next
+                sendMail.Dispose()
+                Mail.Dispose()
             End If
             ' The balance section is hidden again on every call, whether or not a mail was sent.
             EmailLeaveBalance.Style.Add("display", "none")

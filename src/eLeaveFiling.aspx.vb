@@ -14,6 +14,7 @@ Partial Class eLeave
     ''' returned.
     ''' </summary>
     Private Function CheckExistingLeave(Optional ByVal NewDate As String = "") As Boolean
+        Dim rs As Recordset = Nothing
         Try
 
             CheckExistingLeave = False
@@ -26,7 +27,6 @@ Partial Class eLeave
 
             Dim sql As String
             Dim cutOffDate As String = Nothing
-            Dim rs As Recordset
 
             Dim dt As New DataTable
             Dim dr As DataRow = Nothing
@@ -66,9 +66,9 @@ Partial Class eLeave
 
                 Dim strwhere As String = Nothing
                 ' Session keys are case-insensitive, so this reads the "amend" flag the navigation
-                ' buttons set. When amending, the request's own row (pRowID) is excluded so it
-                ' does not count as a clash with itself.
-                If Session("Amend") = 1 Then strwhere = " WHERE NOT RowID = " & ViewState("pRowID")
+                ' buttons set. When amending, the request's own row (pRowID) is passed to the
+                ' procedure, which excludes it so it does not count as a clash with itself.
+                If Session("Amend") = 1 Then strwhere = ", " & CInt(ViewState("pRowID"))
                 ' Each single quote is doubled so that a value containing an apostrophe stays
                 ' inside its SQL string literal.
                 sql = "EXEC sp_CheckExistingLeave '" & Replace(Session("Biocode").ToString, "'", "''") & "', '" & Replace(cutOffDate, "'", "''") & "', '" & Replace(drpTypesOfLeaves.SelectedValue, "'", "''") & "'"
@@ -133,6 +133,7 @@ Partial Class eLeave
         Catch ex As Exception
             CatchErrors()
         End Try
+        If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
     End Function
 
     Protected Sub cmbLeave_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles drpTypesOfLeaves.SelectedIndexChanged

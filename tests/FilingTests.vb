@@ -189,7 +189,59 @@ Public Class FilingTests
         Assert.Equal(remaining, b.Text(If(code = "UT", "lblRemainVL", "lblRemain" & code)))
         Assert.Equal(rule = "balance", Shows(b, "lblNoRemainingBalance"))
         Assert.Equal(rule = "date order", Shows(b, "lblInvalidDateTo"))
-        If rule = "date order" Then Assert.False(SubmitEnabled(b)) Else Assert.True(SubmitEnabled(b))
+        Assert.Equal(rule <> "date order" And rule <> "balance", SubmitEnabled(b))     ' a short balance keeps Submit off after a reason
+    End Sub
+
+    <Fact>
+    Public Sub VacationLeaveIsLateWhenAHolidayLeavesTooFewWorkDays()
+        ' The day before which 7 work days (AllowCancelAfterDays) remain, holidays not counted: VL then is not late.
+        Dim day = Date.Today, workDays = 0, testHoliday As Date = Nothing
+        Dim isHoliday = Function(d As Date) CLng(Db.Scalar("SELECT count(*) FROM Holidays WHERE HolidayDate::date = @p1", d)) > 0
+        Do While workDays < 7
+            If day.DayOfWeek <> DayOfWeek.Saturday AndAlso day.DayOfWeek <> DayOfWeek.Sunday AndAlso Not isHoliday(day) Then
+                workDays += 1
+                If day > Date.Today AndAlso testHoliday = Nothing Then testHoliday = day
+            End If
+            day = day.AddDays(1)
+        Loop
+        Dim b = OpenFiling(NewEmployee())
+        Change(b, "drpTypesOfLeaves", "VL", "txtDateFrom", Ds(day), "txtDateTo", Ds(day))
+        Assert.False(Shows(b, "lblLateFiling"))
+        Db.Scalar("INSERT INTO Holidays (HolidayDate, Description) VALUES (@p1, 'Filing test holiday')", testHoliday)
+        Try
+            Change(b, "txtDateTo", Ds(day.AddDays(1)))                                   ' recomputes the same start
+            Assert.True(Shows(b, "lblLateFiling"))                                       ' 6 work days are left
+        Finally
+            Db.Scalar("DELETE FROM Holidays WHERE Description = 'Filing test holiday'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PageOpensAndLogsOffWithNoWorkDays()
+        Dim bio = NewEmployee()
+        Dim kept = CStr(Db.Scalar("SELECT string_agg(DayNo || ':' || WorkDay, ',') FROM WorkDays"))
+        Db.Scalar("DELETE FROM WorkDays")
+        Dim b As Browser
+        Try
+            b = Login(bio)
+        Finally
+            Db.Scalar("INSERT INTO WorkDays SELECT split_part(d, ':', 1)::int, split_part(d, ':', 2) FROM unnest(string_to_array(@p1, ',')) d", kept)
+        End Try
+        Assert.DoesNotContain("SendAlertJS('Error'", b.Html)
+        b.Post("", Nothing, "btnLogoff")                                                ' the log command was built
+        Assert.Equal(1L, CLng(Db.Scalar("SELECT count(*) FROM eLeave_Logs WHERE LogActivity = 'Logout' AND BioCode = @p1", bio)))
+    End Sub
+
+    <Fact>
+    Public Sub OpeningAndRecomputingReleaseTheirConnections()
+        Dim bio = NewEmployee()
+        Dim b = Login(bio), day = FreeMonday()
+        Assert.InRange(ConnectionsKeptBy(Sub()
+                                             b.Get("eLeaveFiling.aspx")
+                                             b.Post("", Nothing, "btnAdd")
+                                             Change(b, "drpTypesOfLeaves", "VL", "txtDateFrom", Ds(day), "txtDateTo", Ds(day))
+                                             Change(b, "drpReason", "Vacation")
+                                         End Sub), -100, 2)
     End Sub
 
     <Fact>
@@ -212,12 +264,14 @@ Public Class FilingTests
                          PostForm(b, "btnFileUpload", New Dictionary(Of String, String),
                                   New Dictionary(Of String, Tuple(Of String, Byte())) From {{"fleUpload", Tuple.Create(name, New Byte(size - 1) {})}})
                      End Sub
-        upload("note.pdf", 1000) : upload("scan.jpg", 2000)
-        Assert.Contains("<td>note.pdf</td>", b.Html) : Assert.Contains("<td>scan.jpg</td>", b.Html)
-        Assert.True(IO.File.Exists(IO.Path.Combine(folder, "note.pdf")))
+        upload("Ann's note.pdf", 1000) : upload("scan.jpg", 2000)
+        Assert.Contains("<td>Ann&#39;s note.pdf</td>", b.Html) : Assert.Contains("<td>scan.jpg</td>", b.Html)
+        Assert.True(IO.File.Exists(IO.Path.Combine(folder, "Ann's note.pdf")))
+        Dim open = WebUtility.HtmlDecode(Regex.Match(b.Html, "onClick=""SaveToDisk\(([^""]*)\);return false""").Groups(1).Value)
+        Assert.Equal("'js/UploadFiles/" & bio & "/" & Ds(start) & "/Ann's note.pdf'", Regex.Unescape(open))  ' the script opens the saved file
         b.Post("", Nothing, Regex.Match(b.Html, "grdLeaveDetails3\$ctl02\$btnDeleteAttachment").Value)       ' the first row's delete
-        Assert.DoesNotContain("<td>note.pdf</td>", b.Html) : Assert.Contains("<td>scan.jpg</td>", b.Html)
-        Assert.False(IO.File.Exists(IO.Path.Combine(folder, "note.pdf")))
+        Assert.DoesNotContain("Ann&#39;s note.pdf", b.Html) : Assert.Contains("<td>scan.jpg</td>", b.Html)
+        Assert.False(IO.File.Exists(IO.Path.Combine(folder, "Ann's note.pdf")))
         upload("setup.exe", 100)
         Assert.True(Shows(b, "lblInvalidExtension"))
         upload("big.pdf", 2 * 1024 * 1024 + 20 * 1024)
@@ -243,7 +297,8 @@ Public Class FilingTests
         Dim start = FreeMonday()
         Dim b = VlFriToTue(bio, start)
         Assert.True(SubmitEnabled(b))
-        PostForm(b, "btnSubmit", New Dictionary(Of String, String) From {{"byteImgSignature", Signature}, {"txtReason", "Family trip"}})
+        PostForm(b, "btnSubmit", New Dictionary(Of String, String) From {{"byteImgSignature", Signature}, {"txtReason", "Family trip"}},
+                 New Dictionary(Of String, Tuple(Of String, Byte())) From {{"fleUpload", Tuple.Create("setup.exe", New Byte(99) {})}})
         Assert.Contains("Your leave has been successfully filed", b.Html)
         Dim id = CInt(Db.Scalar("SELECT RowID FROM LeaveH WHERE EmpCode = 'F' || @p1", bio))
         Assert.Equal(3D, CDec(Db.Scalar("SELECT LeaveConsumed FROM LeaveH WHERE RowID = @p1", id)))
@@ -252,11 +307,34 @@ Public Class FilingTests
         Assert.Equal("7", b.Text("lblVL"))                                               ' the balance is lowered
         Dim sigFile = IO.Path.GetFullPath(IO.Path.Combine(AppContext.BaseDirectory, "../../../../src/images/Signature/Filling", id & ".png"))
         Assert.Equal(4000L, New IO.FileInfo(sigFile).Length)
+        Assert.False(IO.Directory.Exists(IO.Path.GetFullPath(IO.Path.Combine(sigFile, "../../../../js/LeaveAttachments/F" & bio))))   ' the .exe is not kept
         Dim dates = start.AddDays(4).ToString("MMM dd, yyyy", Us) & " to " & start.AddDays(8).ToString("MMM dd, yyyy", Us)
         Dim mails = Mail.Messages().Where(Function(m) m.Contains(dates) AndAlso m.Contains("Filer " & bio)).ToList()
         Assert.Contains(mails, Function(m) m.Contains("To: f" & bio & "@eleave.test") AndAlso m.Contains("<td>3</td>"))
         Assert.Contains(mails, Function(m) m.Contains("To: f" & off1 & "@eleave.test") AndAlso m.Contains("<td>3</td>"))
         Assert.Equal("1", Login(off1).Text("lblOfficer1Notif"))                          ' the officer's badge counts it
+    End Sub
+
+    <Fact>
+    Public Sub SubmitLeavesOutARegularHoliday()
+        ' A Tuesday of one-digit month and day (as 03/04) made a regular holiday, in a VL from Monday to Wednesday.
+        Dim tuesday = FreeMonday().AddDays(1)
+        Do Until tuesday.Month < 10 AndAlso tuesday.Day < 10 AndAlso CLng(Db.Scalar("SELECT count(*) FROM RegularHoliday WHERE Dates IN (@p1, @p2)",
+                                                                                       tuesday.AddDays(-1).ToString("MM/dd", Us), tuesday.AddDays(1).ToString("MM/dd", Us))) = 0
+            tuesday = tuesday.AddDays(7)
+        Loop
+        Dim bio = NewEmployee()
+        Db.Scalar("INSERT INTO RegularHoliday VALUES (@p1, 'Filing test holiday')", tuesday.ToString("MM/dd", Us))
+        Try
+            Dim b = OpenFiling(bio)
+            Change(b, "drpTypesOfLeaves", "VL", "txtDateFrom", Ds(tuesday.AddDays(-1)), "txtDateTo", Ds(tuesday.AddDays(1)))
+            Change(b, "drpReason", "Vacation")
+            PostForm(b, "btnSubmit", New Dictionary(Of String, String) From {{"byteImgSignature", Signature}, {"txtReason", "Trip"}})
+        Finally
+            Db.Scalar("DELETE FROM RegularHoliday WHERE Description = 'Filing test holiday'")
+        End Try
+        Assert.Equal(Ds(tuesday.AddDays(-1)) & "," & Ds(tuesday.AddDays(1)),
+                     CStr(Db.Scalar("SELECT string_agg(to_char(LeaveDate, 'MM/DD/YYYY'), ',' ORDER BY LeaveDate) FROM LeaveD WHERE BioCode = @p1", bio)))
     End Sub
 
     <Fact>

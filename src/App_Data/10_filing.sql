@@ -324,12 +324,13 @@ RETURNS TABLE (EmpCode varchar, BioCode varchar, EmpName varchar, EmailAdd varch
   WHERE e.BioCode = trim(pBiocode)
 $$;
 
--- Leave days the employee already has on the given day (cancelled and disapproved leaves left out).
-CREATE FUNCTION sp_CheckExistingLeave(pBiocode varchar, pDate varchar, pLeaveCode varchar DEFAULT '')
+-- Leave days the employee already has on the given day (cancelled and disapproved leaves, and the leave being
+-- amended, pExceptRowID, left out).
+CREATE FUNCTION sp_CheckExistingLeave(pBiocode varchar, pDate varchar, pLeaveCode varchar DEFAULT '', pExceptRowID int DEFAULT 0)
 RETURNS TABLE ("Date" timestamp, Leave varchar, RowID int) LANGUAGE sql STABLE AS $$
   SELECT d.LeaveDate, d.LeaveCode, h.RowID
   FROM LeaveD d JOIN LeaveH h ON h.RowID = d.LeaveHID
-  WHERE d.BioCode = trim(pBiocode) AND d.LeaveDate::date = nullif(trim(pDate), '')::date
+  WHERE d.BioCode = trim(pBiocode) AND d.LeaveDate::date = nullif(trim(pDate), '')::date AND h.RowID <> pExceptRowID
     AND NOT h.Cancelled AND h.Status <> 'Disapproved' AND h.Status2 <> 'Disapproved'
   ORDER BY d.LeaveDate
 $$;
