@@ -53,6 +53,7 @@ Partial Public Class eLeaveChecking
             ' database name also serves as the login.
             Dim cn As New SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName & "")
 
+            rs.Close()
             rs = dbConn.Execute(SQL)
 
             Dim cmd As New SqlCommand
@@ -184,6 +185,7 @@ Partial Public Class eLeaveChecking
 
             SQL = "EXEC sp_GetLeaveCodes '" & Replace(Session("EmpCode"), "'", "''") & "'"
 
+            rs.Close()
             rs = New ADODB.Recordset
 
             rs = dbConn.Execute(SQL)
@@ -194,6 +196,7 @@ Partial Public Class eLeaveChecking
                 rs.MoveNext()
             Loop
 
+            rs.Close()
             rs = New ADODB.Recordset
 
             ds = New DataSet
@@ -233,6 +236,7 @@ Partial Public Class eLeaveChecking
 
             SQL = "Select * FROM [fn_CheckEmpWithSupervisor] ('" & Replace(Session("EmpBiocode"), "'", "''") & "')"
 
+            rs.Close()
             rs = dbConn.Execute(SQL)
 
             If rs.EOF = False Then
@@ -241,6 +245,7 @@ Partial Public Class eLeaveChecking
 
                 SQL = "EXEC sp_SignaturesName_Display '" & Replace(Session("EmpBiocode"), "'", "''") & "'"
 
+                rs.Close()
                 rs = dbConn.Execute(SQL)
 
                 If rs.EOF = False Then
@@ -280,6 +285,7 @@ Partial Public Class eLeaveChecking
 
                 End If
             End If
+            rs.Close()
 
             lblerrHRRemarks.Visible = False
             lblerrHRStatus.Visible = False

@@ -73,10 +73,10 @@ Partial Class RepLeaveHistory
     Dim gDedn As Integer = 32
     Dim gCancelled As Integer = 33
     Dim gChargeToVL As Integer = 34
-    Dim gHRProcessedBy As Integer = 34
-    Dim gHRRemarks As Integer = 35
-    Dim gIOsRemarks As Integer = 36
-    Dim gManagersRemarks As Integer = 37
+    Dim gHRProcessedBy As Integer = 35
+    Dim gHRRemarks As Integer = 36
+    Dim gIOsRemarks As Integer = 37
+    Dim gManagersRemarks As Integer = 38
 
 
     Private Sub SQLServerConnect()
@@ -133,6 +133,7 @@ Partial Class RepLeaveHistory
                 lblHRNotifMobi.Text = rs.Fields("HRCount").Value
                 divHRNotifMobi.Visible = Val(rs.Fields("HRCount").Value) > 0
             End If
+            rs.Close()
 
             ' The amendment count is not queried in this method, so its label's current text feeds
             ' the total. Val turns non-numeric text into 0. With 3 for checking and 0 for
@@ -189,6 +190,7 @@ Partial Class RepLeaveHistory
                 lblOfficer1NotifMobi.Text = rs.Fields("Officer1Count").Value
                 divOfficer1NotifMobi.Visible = Val(rs.Fields("Officer1Count").Value) > 0
             End If
+            rs.Close()
         Else
             lblOfficer1Notif.Text = 0
             divOfficer1Notif.Visible = False
@@ -220,6 +222,7 @@ Partial Class RepLeaveHistory
                 lblOfficer2NotifMobi.Text = rs.Fields("Officer2Count").Value
                 divOfficer2NotifMobi.Visible = Val(rs.Fields("Officer2Count").Value) > 0
             End If
+            rs.Close()
         Else
             lblOfficer2Notif.Text = 0
             divOfficer2Notif.Visible = False
@@ -244,6 +247,8 @@ Partial Class RepLeaveHistory
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -327,57 +332,60 @@ Partial Class RepLeaveHistory
         Dim conn As New SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
 
         conn.Open()
+        Try
+            sSQL = "sp_GetLeaveCodes ''"
 
-        sSQL = "sp_GetLeaveCodes ''"
+            With cmd
+                .CommandText = sSQL
+                .CommandType = CommandType.Text
+                .Connection = conn
+            End With
 
-        With cmd
-            .CommandText = sSQL
-            .CommandType = CommandType.Text
-            .Connection = conn
-        End With
+            rs = cmd.ExecuteReader
 
-        rs = cmd.ExecuteReader
+            With cmbStatus
+                ' With no rows the list is left untouched, so the "ALL" entry is added only when leave
+                ' codes exist.
+                If rs.HasRows Then
+                    .Items.Add("ALL")
+                    .DataSource = rs
+                    .DataValueField = "LeaveCode"
+                    .DataTextField = "LeaveDesc"
+                    .DataBind()
+                End If
+            End With
 
-        With cmbStatus
-            ' With no rows the list is left untouched, so the "ALL" entry is added only when leave
-            ' codes exist.
-            If rs.HasRows Then
-                .Items.Add("ALL")
-                .DataSource = rs
-                .DataValueField = "LeaveCode"
-                .DataTextField = "LeaveDesc"
-                .DataBind()
-            End If
-        End With
+            ' The reader must be closed before the same command and connection run the next query,
+            ' since a SqlConnection allows one open reader at a time by default.
+            rs.Close()
 
-        ' The reader must be closed before the same command and connection run the next query,
-        ' since a SqlConnection allows one open reader at a time by default.
-        rs.Close()
+            sSQL = "EXEC sp_List_Employees @Biocode"
 
-        sSQL = "EXEC sp_List_Employees @Biocode"
+            With cmd
+                .CommandText = sSQL
+                .CommandType = CommandType.Text
+                .Connection = conn
+                ' Only the second query takes a parameter; the command's parameter list was empty
+                ' until here.
+                .Parameters.AddWithValue("@Biocode", "" & Session("Biocode"))
+            End With
 
-        With cmd
-            .CommandText = sSQL
-            .CommandType = CommandType.Text
-            .Connection = conn
-            ' Only the second query takes a parameter; the command's parameter list was empty
-            ' until here.
-            .Parameters.AddWithValue("@Biocode", "" & Session("Biocode"))
-        End With
+            rs = cmd.ExecuteReader
 
-        rs = cmd.ExecuteReader
+            With cmbEmployees
+                If rs.HasRows Then
 
-        With cmbEmployees
-            If rs.HasRows Then
+                    .DataSource = rs
+                    .DataValueField = "EmpCode"
+                    .DataTextField = "Employee"
+                    .DataBind()
+                End If
+            End With
 
-                .DataSource = rs
-                .DataValueField = "EmpCode"
-                .DataTextField = "Employee"
-                .DataBind()
-            End If
-        End With
-
-        rs.Close()
+            rs.Close()
+        Finally
+            conn.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -606,9 +614,8 @@ Partial Class RepLeaveHistory
             ViewState("SortExpr") = ""
 
             ' Keeps the part of the server name before the first backslash, so "HOST\INST" gives
-            ' "HOST". With no backslash InStr returns 0, Left gets -1 and throws, and the catch
-            ' below handles it.
-            gServer = Left(Session("Server").ToString, InStr(Session("Server").ToString, "\") - 1)
+            ' "HOST". With no backslash the whole name is the host.
+            gServer = Split(Session("Server").ToString, "\")(0)
             gServerName = Session("Server").ToString()
             gDatabaseName = Session("Database").ToString
 
@@ -639,6 +646,13 @@ Partial Class RepLeaveHistory
                 ErrMsgPopup.Show()
             End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
     End Sub
 
     Protected Sub cmdFilters_Click(sender As Object, e As EventArgs) Handles cmdFilters.Click

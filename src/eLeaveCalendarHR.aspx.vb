@@ -49,6 +49,13 @@ Partial Public Class eLeaveCalendarHR
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
+    End Sub
+
 #End Region
 
 
@@ -172,6 +179,8 @@ Partial Public Class eLeaveCalendarHR
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -441,7 +450,8 @@ Partial Public Class eLeaveCalendarHR
 
 
         Else
-            MsgBox("No leave found.", MsgBoxStyle.Critical, "Error!")
+            lblErrorMsg.Text = "No leave found."
+            ErrMsgPopup.Show()
         End If
     End Sub
     Private Sub InitLegendFilters()
@@ -494,7 +504,8 @@ Partial Public Class eLeaveCalendarHR
 
 
         Else
-            MsgBox("No companies found.", MsgBoxStyle.Critical, "Error!")
+            lblErrorMsg.Text = "No companies found."
+            ErrMsgPopup.Show()
         End If
     End Sub
     Private Sub GetLeaves(MM As String, YYYY As String)
@@ -545,7 +556,7 @@ Partial Public Class eLeaveCalendarHR
 
                         dataCal = dataCal & rsData.Fields("start").Value & ","
                         dataCal = dataCal & rsData.Fields("end").Value & ","
-                        dataCal = dataCal & rsData.Fields("name").Value & ","
+                        dataCal = dataCal & Replace(rsData.Fields("name").Value, ",", " ") & ","
 
                         If foundrows.Count > 0 Then
                             dataCal = dataCal & foundrows(0).Item("BackColor").ToString & ","
@@ -561,7 +572,7 @@ Partial Public Class eLeaveCalendarHR
             End If
 
             If cs.IsStartupScriptRegistered(Me.GetType(), "OnClick") = False Then
-                Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "InitializeCalendar(" & Session("CalendarMonth") & ", " & Session("CalendarYear") & ", '" & dataCal & "');", True)
+                Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "InitializeCalendar(" & Session("CalendarMonth") & ", " & Session("CalendarYear") & ", '" & HttpUtility.JavaScriptStringEncode(dataCal) & "');", True)
             End If
 
             rsData.Close()
@@ -665,6 +676,8 @@ Partial Public Class eLeaveCalendarHR
         Dim errMsg As String
         Try
             errMsg = ""
+            ' The log row is written in a transaction of its own, so a failed write is rolled back.
+            dbConn.BeginTrans()
 
             With mcommLogsInsert
 
@@ -677,6 +690,8 @@ Partial Public Class eLeaveCalendarHR
 
                 If Trim(errMsg & "") <> "" Then
                     dbConn.RollbackTrans()
+                Else
+                    dbConn.CommitTrans()
                 End If
             End With
         Catch ex As Exception
@@ -766,7 +781,7 @@ Partial Public Class eLeaveCalendarHR
 
             Dim fn As String = "LeaveCalendarExport_" & DateTime.Now.ToString & ".xls"
 
-            Response.AddHeader("content-disposition", "attachment;filename=" & fn)
+            Response.AddHeader("content-disposition", "attachment;filename=""" & fn & """")
             Response.Charset = ""
             Response.ContentType = "application/vnd.ms-excel"
 

@@ -166,6 +166,8 @@ Partial Class eLeaveChecking
         Else
             btnForApproval.Text = "RFL Application "
 
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -187,6 +189,9 @@ Partial Class eLeaveChecking
         End Try
     End Sub
     Private Sub LoadGrid()
+        ' This local SqlConnection hides the ADODB dbConn field and uses the same credentials.
+        Dim dbConn As New SqlConnection("Data Source=" & gServerName & _
+                                                  ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
         Try
             MainDetails = New ArrayList
             With MainDetails
@@ -211,9 +216,6 @@ Partial Class eLeaveChecking
                 End If
             End With
 
-            ' This local SqlConnection hides the ADODB dbConn field and uses the same credentials.
-            Dim dbConn As New SqlConnection("Data Source=" & gServerName & _
-                                                      ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
             Dim dCmd As New SqlCommand
             Dim dAdapt As New SqlDataAdapter
             Dim dTable As New DataSet
@@ -273,6 +275,7 @@ Partial Class eLeaveChecking
             End With
             dbConn.Close()
         Catch ex As Exception
+            dbConn.Close()
             ViewState("Editing") = Nothing
             CatchErrors()
         End Try
@@ -339,9 +342,8 @@ Partial Class eLeaveChecking
             btnCheckingMobi.Visible = IIf(Session("IsHR").ToString() = "1", True, False)
             ViewState("SortExpr") = ""
             ' The server name is cut at the first backslash, so "HOST\INST" gives gServer "HOST".
-            ' With no backslash InStr returns 0, Left gets -1 and throws, and the Catch reports it
-            ' through CatchErrors.
-            gServer = Left(Session("Server").ToString(), InStr(Session("Server").ToString(), "\") - 1)
+            ' With no backslash the whole name is the host.
+            gServer = Split(Session("Server").ToString(), "\")(0)
             gServerName = Session("Server").ToString
             gDatabaseName = Session("Database").ToString()
 
@@ -365,10 +367,13 @@ Partial Class eLeaveChecking
 
             drResult = dbConn.Execute("EXEC sp_Display_WorkDays '" & Replace(Session("DepotCode") & "", "'", "''") & "' , '" & Replace(Session("Biocode") & "", "'", "''") & "'")
             ' GetRows returns a two-dimensional array. For Each walks every element, so every
-            ' field of every record is added.
-            For Each strEmployee In drResult.GetRows()
-                WorkDays.Add(Trim(strEmployee))
-            Next
+            ' field of every record is added. With no rows there are no work days.
+            If Not drResult.EOF Then
+                For Each strEmployee In drResult.GetRows()
+                    WorkDays.Add(Trim(strEmployee))
+                Next
+            End If
+            drResult.Close()
 
             ' Filter lists are filled only on the first request, so postbacks keep the user's
             ' selections.
@@ -418,6 +423,13 @@ Partial Class eLeaveChecking
             ViewState("Editing") = Nothing
             CatchErrors()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
     End Sub
 
     Protected Sub grdLeave_DataBound(sender As Object, e As EventArgs) Handles grdLeave.DataBound

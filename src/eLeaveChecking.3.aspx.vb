@@ -92,6 +92,7 @@ Partial Class eLeaveChecking
             If rs.EOF = False Then
                 BioCode = Trim(rs("Biocode").Value) & ""
             End If
+            rs.Close()
 
             Dim myConnection As New SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
             Dim query As String = "EXEC sp_UploadFiles @BioCode, @LeaveDate"
@@ -161,97 +162,100 @@ Partial Class eLeaveChecking
         ' One open connection serves all four lists. Each reader must be closed before the next
         ' ExecuteReader, because a connection allows only one open reader here.
         myConnection.Open()
+        Try
+            '' EMPLOYEES
+            sqlSelect = "EXEC sp_HRLoadDropDown 'cmbEmployees'"
 
-        '' EMPLOYEES
-        sqlSelect = "EXEC sp_HRLoadDropDown 'cmbEmployees'"
-
-        With myCommand
-            .CommandText = sqlSelect
-            .CommandType = CommandType.Text
-            .Connection = myConnection
-            ' The timeout stays set for the later queries because the same command object is
-            ' reused.
-            .CommandTimeout = 1000
-        End With
-
-        sdr = myCommand.ExecuteReader()
-        ' When a query returns no rows, the list keeps whatever items it already had.
-        If sdr.HasRows Then
-            With cmbEmployees
-                .DataSource = sdr
-                .DataValueField = "EmpCode"
-                .DataTextField = "Employee"
-                .DataBind()
+            With myCommand
+                .CommandText = sqlSelect
+                .CommandType = CommandType.Text
+                .Connection = myConnection
+                ' The timeout stays set for the later queries because the same command object is
+                ' reused.
+                .CommandTimeout = 1000
             End With
-        End If
-        sdr.Close()
 
-        '' LEAVE TYPE
-        sqlSelect = "EXEC sp_HRLoadDropDown 'cmbLeaveType'"
+            sdr = myCommand.ExecuteReader()
+            ' When a query returns no rows, the list keeps whatever items it already had.
+            If sdr.HasRows Then
+                With cmbEmployees
+                    .DataSource = sdr
+                    .DataValueField = "EmpCode"
+                    .DataTextField = "Employee"
+                    .DataBind()
+                End With
+            End If
+            sdr.Close()
 
-        With myCommand
-            .CommandText = sqlSelect
-            .CommandType = CommandType.Text
-            .Connection = myConnection
-        End With
+            '' LEAVE TYPE
+            sqlSelect = "EXEC sp_HRLoadDropDown 'cmbLeaveType'"
 
-        sdr = myCommand.ExecuteReader()
-        If sdr.HasRows Then
-            With cmbLeaveType
-                .DataSource = sdr
-                .DataValueField = "LeaveCode"
-                .DataTextField = "LeaveDesc"
-                .DataBind()
+            With myCommand
+                .CommandText = sqlSelect
+                .CommandType = CommandType.Text
+                .Connection = myConnection
             End With
-        End If
-        sdr.Close()
 
-        'HR STATUS
-        sqlSelect = "EXEC sp_HRLoadDropDown 'cmbStatus'"
-        With myCommand
-            .CommandText = sqlSelect
-            .CommandType = CommandType.Text
-            .Connection = myConnection
-        End With
-        sdr = myCommand.ExecuteReader()
+            sdr = myCommand.ExecuteReader()
+            If sdr.HasRows Then
+                With cmbLeaveType
+                    .DataSource = sdr
+                    .DataValueField = "LeaveCode"
+                    .DataTextField = "LeaveDesc"
+                    .DataBind()
+                End With
+            End If
+            sdr.Close()
 
-        ' Nothing is cleared when there are no rows, so the blank and ALL entries are only added
-        ' when at least one status exists.
-        If sdr.HasRows Then
-            cmbStatus.Items.Clear()
-            cmbHRStatus.Items.Clear()
-            cmbStatus.Items.Insert(0, New ListItem("", ""))
-            cmbStatus.Items.Insert(1, New ListItem("ALL", "ALL"))
-            cmbHRStatus.Items.Insert(0, New ListItem(" ", ""))
-            ' cmbStatus already holds blank and ALL, so status rows start at index 2. cmbHRStatus
-            ' holds only the blank, so its rows start at cnt - 1. For example, the third status
-            ' goes to index 4 in cmbStatus and index 3 in cmbHRStatus.
-            cnt = 2
-            While sdr.Read
-                cmbHRStatus.Items.Insert(cnt - 1, (New ListItem(sdr("Description"), sdr("HRStatusCode"))))
-                cmbStatus.Items.Insert(cnt, (New ListItem(sdr("Description"), sdr("HRStatusCode"))))
-                cnt = cnt + 1
-            End While
-        End If
-        sdr.Close()
-
-        ''Company
-        sqlSelect = "EXEC sp_HRLoadDropDown 'cmbSubsidiary'"
-        With myCommand
-            .CommandText = sqlSelect
-            .CommandType = CommandType.Text
-            .Connection = myConnection
-        End With
-        sdr = myCommand.ExecuteReader()
-        If sdr.HasRows Then
-            With cmbSubsidiary
-                .DataSource = sdr
-                .DataValueField = "compcode"
-                .DataTextField = "compname"
-                .DataBind()
+            'HR STATUS
+            sqlSelect = "EXEC sp_HRLoadDropDown 'cmbStatus'"
+            With myCommand
+                .CommandText = sqlSelect
+                .CommandType = CommandType.Text
+                .Connection = myConnection
             End With
-        End If
-        sdr.Close()
+            sdr = myCommand.ExecuteReader()
+
+            ' Nothing is cleared when there are no rows, so the blank and ALL entries are only added
+            ' when at least one status exists.
+            If sdr.HasRows Then
+                cmbStatus.Items.Clear()
+                cmbHRStatus.Items.Clear()
+                cmbStatus.Items.Insert(0, New ListItem("", ""))
+                cmbStatus.Items.Insert(1, New ListItem("ALL", "ALL"))
+                cmbHRStatus.Items.Insert(0, New ListItem(" ", ""))
+                ' cmbStatus already holds blank and ALL, so status rows start at index 2. cmbHRStatus
+                ' holds only the blank, so its rows start at cnt - 1. For example, the third status
+                ' goes to index 4 in cmbStatus and index 3 in cmbHRStatus.
+                cnt = 2
+                While sdr.Read
+                    cmbHRStatus.Items.Insert(cnt - 1, (New ListItem(sdr("Description"), sdr("HRStatusCode"))))
+                    cmbStatus.Items.Insert(cnt, (New ListItem(sdr("Description"), sdr("HRStatusCode"))))
+                    cnt = cnt + 1
+                End While
+            End If
+            sdr.Close()
+
+            ''Company
+            sqlSelect = "EXEC sp_HRLoadDropDown 'cmbSubsidiary'"
+            With myCommand
+                .CommandText = sqlSelect
+                .CommandType = CommandType.Text
+                .Connection = myConnection
+            End With
+            sdr = myCommand.ExecuteReader()
+            If sdr.HasRows Then
+                With cmbSubsidiary
+                    .DataSource = sdr
+                    .DataValueField = "compcode"
+                    .DataTextField = "compname"
+                    .DataBind()
+                End With
+            End If
+            sdr.Close()
+        Finally
+            myConnection.Close()
+        End Try
     End Sub
 
     ''' <summary>

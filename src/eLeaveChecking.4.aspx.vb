@@ -297,7 +297,7 @@ Partial Class eLeaveChecking
                         ' now are the body and second paragraph rewritten for the officers, so
                         ' moving this above the employee's MailMessenger call would send the
                         ' officer wording to the employee.
-                        lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please communicate compliance or action to HRDAO thru email at <a href='hrd@hr-office.example'>hrd@hr-office.example</a>.", "")
+                        lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please communicate compliance or action to HRDAO thru email at <a href='mailto:hrd@hr-office.example'>hrd@hr-office.example</a>.", "")
                         lblBody.Text = "The leave application of " & vToMail & " has been tagged as <span style='font-family: Calibri; font-size: 11pt; font-weight:bold'>" & Trim(cmbHRStatus.SelectedItem.Text.ToUpper) & "</span> by HRDAO. Details are as follows:"
 
 
@@ -317,6 +317,7 @@ Partial Class eLeaveChecking
                         End If
 
                     End If
+                    eRecordset.Close()
                     SendAlert("Success", "Leave has been processed and sent.", "success")
                 Else
                     SendAlert("Success", "Leave has been processed.", "success")
@@ -400,7 +401,7 @@ Partial Class eLeaveChecking
             objNetworkCredential.UserName = Session("MailFrom").ToString()
             objNetworkCredential.Password = Session("MailPass").ToString()
             'Create a new instance of System.Net.Mail.SMTPClient
-            Dim objSmtpClient As New SmtpClient()
+            Dim objSmtpClient As SmtpClient
 
             Dim MailsPorts() As String
 
@@ -435,6 +436,8 @@ Partial Class eLeaveChecking
                     Exit For
                 End If
             Next
+            objSmtpClient.Dispose()
+            mailMsg.Dispose()
         End If
     End Sub
 

@@ -162,7 +162,7 @@ Public Class eLeaveMaintenance
     Dim mcommLogsInsert As ADODB.Command
     Dim mcommResetSL As ADODB.Command
     Protected Sub SendAlert(ByVal Title As String, ByVal Msg As String, Optional ByVal ICN As String = "warning")
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "alert", "SendAlertJS('" & Title & "','" & Msg & "','" & ICN & "');", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "alert", "SendAlertJS('" & HttpUtility.JavaScriptStringEncode(Title) & "','" & HttpUtility.JavaScriptStringEncode(Msg) & "','" & HttpUtility.JavaScriptStringEncode(ICN) & "');", True)
     End Sub
     Private Function SqlText(ByVal value As Object) As String
         Return CStr(value & "").Replace("'", "''")
@@ -275,6 +275,8 @@ Public Class eLeaveMaintenance
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -373,6 +375,7 @@ Public Class eLeaveMaintenance
             End With
         End If
         dReader.Close()
+        sqlConn.Close()
     End Sub
 
     Public Property GridViewSortDirection() As System.Web.UI.WebControls.SortDirection
@@ -596,7 +599,7 @@ Public Class eLeaveMaintenance
             End If
             ViewState("SortExpr") = ""
 
-            gServer = Left(Session("Server").ToString(), (InStr(Session("Server").ToString(), "\") - 1))
+            gServer = Split(Session("Server").ToString(), "\")(0)
             gServerName = Session("Server").ToString()
             gDatabaseName = Session("Database").ToString()
 
@@ -671,6 +674,13 @@ Public Class eLeaveMaintenance
             CatchErrors()
             Return
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
     End Sub
 
     Protected Sub cmdFilters_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFilters.Click
@@ -876,6 +886,7 @@ Public Class eLeaveMaintenance
             dbConn.CommitTrans()
             SaveRecords = True
         Catch ex As Exception
+            dbConn.RollbackTrans()
             CatchErrors()
             Exit Function
         End Try
@@ -884,6 +895,8 @@ Public Class eLeaveMaintenance
         Dim pErrMsg As String
         pErrMsg = ""
         Try
+            ' The log row is written in a transaction of its own, so a failed write is rolled back.
+            dbConn.BeginTrans()
             With mcommLogsInsert
                 .Parameters("@pLogActivity").Value = LogActivity
                 .Parameters("@pBioCode").Value = BioCode
@@ -893,6 +906,8 @@ Public Class eLeaveMaintenance
             End With
             If Trim(pErrMsg & "") <> "" Then
                 dbConn.RollbackTrans()
+            Else
+                dbConn.CommitTrans()
             End If
         Catch ex As Exception
             dbConn.RollbackTrans()
@@ -932,14 +947,15 @@ Public Class eLeaveMaintenance
                 Exit Sub
             End If
 
-            SendAlert("Success", "All SL credit of employees has been reset.", "success")
-
             dbConn.CommitTrans()
+
+            SendAlert("Success", "All SL credit of employees has been reset.", "success")
 
             LoadGrid()
 
         Catch ex As Exception
             dbConn.RollbackTrans()
+            CatchErrors()
             Exit Sub
         End Try
     End Sub

@@ -174,6 +174,7 @@ Public Class RepLeaveBalances
                 lblHRNotifMobi.Text = recordSource.Fields("HRCount").Value
                 divHRNotifMobi.Visible = IIf(Val(recordSource.Fields("HRCount").Value) > 0, True, False)
             End If
+            recordSource.Close()
 
             If Val(lblHRNotif.Text) + Val(lblHRNotif_Amend.Text) > 0 Then
                 lblHRMainNotif.Text = Val(lblHRNotif.Text) + Val(lblHRNotif_Amend.Text)
@@ -215,6 +216,7 @@ Public Class RepLeaveBalances
                 lblOfficer1NotifMobi.Text = recordSource.Fields("Officer1Count").Value
                 divOfficer1NotifMobi.Visible = IIf(Val(recordSource.Fields("Officer1Count").Value) > 0, True, False)
             End If
+            recordSource.Close()
 
         Else
             lblOfficer1Notif.Text = 0
@@ -240,6 +242,7 @@ Public Class RepLeaveBalances
                 lblOfficer2NotifMobi.Text = recordSource.Fields("Officer2Count").Value
                 divOfficer2NotifMobi.Visible = IIf(Val(recordSource.Fields("Officer2Count").Value) > 0, True, False)
             End If
+            recordSource.Close()
 
         Else
             lblOfficer2Notif.Text = 0
@@ -261,6 +264,8 @@ Public Class RepLeaveBalances
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -336,9 +341,10 @@ Public Class RepLeaveBalances
 
         'Companies
         Dim oRead As SqlDataReader
+        Dim oConn As New SqlClient.SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
 
         Try
-            Dim qry As String, oConn As New SqlClient.SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName), oCmd As New SqlClient.SqlCommand
+            Dim qry As String, oCmd As New SqlClient.SqlCommand
 
             oConn.Open()
 
@@ -392,9 +398,10 @@ Public Class RepLeaveBalances
 
             End With
             oRead.Close()
-
+            oConn.Close()
 
         Catch ex As Exception
+            oConn.Close()
             CatchErrors()
         End Try
     End Sub
@@ -488,6 +495,13 @@ Public Class RepLeaveBalances
         Catch ex As Exception
             CatchErrors()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
     End Sub
 
     Private Sub LoadGrid()
@@ -646,7 +660,8 @@ Public Class RepLeaveBalances
             Dim ErrMsg As String
             ErrMsg = ""
 
-            'background activities
+            'background activities, in a transaction of their own, so a failed log write is rolled back
+            dbConn.BeginTrans()
             With mcommLogsInsert
                 .Parameters("@pLogActivity").Value = LogActivity
                 .Parameters("@pBioCode").Value = BioCode
@@ -656,7 +671,8 @@ Public Class RepLeaveBalances
                 ErrMsg = .Parameters("@pErrMsg").Value & ""
                 If Trim(ErrMsg & "") <> "" Then
                     dbConn.RollbackTrans()
-
+                Else
+                    dbConn.CommitTrans()
                 End If
             End With
         Catch ex As Exception
@@ -708,6 +724,7 @@ skipThisCheck:
 
             End With
             oRead.Close()
+            oConn.Close()
 
             'reset the Asof Date for a new company to avoid user to use previos data
             txtAsofDate.Text = ""

@@ -145,6 +145,7 @@ Public Class myAttendance
                 lblHRNotifMobi.Text = rsHRCount.Fields("HRCount").Value
                 divHRNotifMobi.Visible = Val(rsHRCount.Fields("HRCount").Value) > 0
             End If
+            rsHRCount.Close()
 
             If Val(lblHRNotif.Text) + Val(lblHRNotif_Amend.Text) > 0 Then
                 lblHRMainNotif.Text = Val(lblHRNotif.Text) + Val(lblHRNotif_Amend.Text)
@@ -196,6 +197,7 @@ Public Class myAttendance
                 lblOfficer1NotifMobi.Text = rsHRCount.Fields("Officer1Count").Value
                 divOfficer1NotifMobi.Visible = Val(rsHRCount.Fields("Officer1Count").Value) > 0
             End If
+            rsHRCount.Close()
         Else
             lblOfficer1Notif.Text = 0
             divOfficer1Notif.Visible = False
@@ -229,6 +231,7 @@ Public Class myAttendance
                 lblOfficer2NotifMobi.Text = rsHRCount.Fields("Officer2Count").Value
                 divOfficer2NotifMobi.Visible = Val(rsHRCount.Fields("Officer2Count").Value) > 0
             End If
+            rsHRCount.Close()
         Else
             lblOfficer2Notif.Text = 0
             divOfficer2Notif.Visible = False
@@ -248,6 +251,8 @@ Public Class myAttendance
             lblOfficerMainNotifMobi.Visible = True
         Else
             btnForApproval.Text = "RFL Application "
+            lblOfficerMainNotif.Text = 0
+            lblOfficerMainNotif.Visible = False
             lblOfficerMainNotifMobi.Text = 0
             lblOfficerMainNotifMobi.Visible = False
         End If
@@ -265,6 +270,7 @@ Public Class myAttendance
                     Holidays.Add(CDate(Trim(value) & "").ToString("MM/dd/yyyy"))
                 Next
             End If
+            rsHolidays.Close()
 
             Dim adapter As New SqlClient.SqlDataAdapter
             Dim cmd As New SqlClient.SqlCommand
@@ -346,6 +352,7 @@ Public Class myAttendance
                 End If
                 grdArchive.Columns.Add(dControl)
             Next
+            rsArchive.Close()
 
             With grdArchive
                 .DataSource = Nothing
@@ -432,7 +439,7 @@ Public Class myAttendance
             End If
 
 
-            gServer = Left(Session.Item("Server").ToString, InStr(Session.Item("Server").ToString, "\") - 1)
+            gServer = Split(Session.Item("Server").ToString, "\")(0)
             gServerName = Session.Item("Server").ToString
             gDatabaseName = Session.Item("Database").ToString
 
@@ -476,6 +483,13 @@ Public Class myAttendance
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The connection opened in Page_Load is closed when the page is done with the request.
+    ''' </summary>
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then dbConn.Close()
+    End Sub
+
     Private Sub LoadDropDowns()
         Try
             Dim sSQL As String
@@ -510,6 +524,8 @@ Public Class myAttendance
             End With
 
         Catch ex As Exception
+            lblErrorMsg.Text = "Error occured! " & Err.Description
+            ErrMsgPopup.Show()
         End Try
     End Sub
 
@@ -540,6 +556,9 @@ Public Class myAttendance
         Response.ContentType = "application/vnd.xls"
         Dim stringWrite As New StringWriter()
         Dim htmlWrite As New HtmlTextWriter(stringWrite)
+        ' Every record goes into the file, not only the page on screen.
+        grdArchive.AllowPaging = False
+        LoadGrid()
         grdArchive.RenderControl(htmlWrite)
         Response.Write(stringWrite.ToString())
         Response.End()
@@ -553,6 +572,8 @@ Public Class myAttendance
             Dim sErrMsg As String
             sErrMsg = ""
 
+            ' The log row is written in a transaction of its own, so a failed write is rolled back.
+            dbConn.BeginTrans()
             With mcommLogsInsert
                 .Parameters("@pLogActivity").Value = LogActivity
                 .Parameters("@pBioCode").Value = BioCode
@@ -563,6 +584,8 @@ Public Class myAttendance
                 sErrMsg = .Parameters("@pErrMsg").Value & ""
                 If Trim(sErrMsg & "") <> "" Then
                     dbConn.RollbackTrans()
+                Else
+                    dbConn.CommitTrans()
                 End If
             End With
         Catch ex As Exception

@@ -52,7 +52,10 @@ Public Class CalMaintTests
     <Fact>
     Public Sub CalendarShowsMonthAndFollowsFilters()
         Setup()
+        Db.Scalar("INSERT INTO hr.Employees (EmpCode, BioCode, EmpLName, EmpFName, EmpMName, CompCode, Password) " &
+                  "VALUES ('CMT07', '90107', 'O''Neil, Jr', 'Ann', 'T', 'C01', 'cm123') ON CONFLICT DO NOTHING")
         Dim today = Date.Today
+        AddLeave("CMT07", "VL", New Date(today.Year, today.Month, 12), New Date(today.Year, today.Month, 12))
         AddLeave("CMT01", "VL", New Date(today.Year, today.Month, 3), New Date(today.Year, today.Month, 4))
         AddLeave("CMT02", "SL", New Date(today.Year, today.Month, 10), New Date(today.Year, today.Month, 10))
         AddLeave("CMT01", "SL", New Date(2024, 3, 5), New Date(2024, 3, 6))
@@ -62,6 +65,7 @@ Public Class CalMaintTests
         Assert.Equal((today.Month - 1).ToString(), m.Groups(1).Value)
         Assert.Contains($"{today:yyyy-MM}-03,{today:yyyy-MM}-04,Tess Calmaint - Vacation Leave,", m.Groups(3).Value)
         Assert.Contains("Carl Calmaint - Sick Leave", m.Groups(3).Value)
+        Assert.Contains($"{today:yyyy-MM}-12,{today:yyyy-MM}-12,Ann O'Neil  Jr - Vacation Leave,", Regex.Unescape(m.Groups(3).Value))  ' a name's quote and comma
         Assert.DoesNotContain("2024-03-05", m.Groups(3).Value)
 
         b.Post("", New Dictionary(Of String, String) From {{"drpMonth", "2"}, {"drpYear", "2024"}}, "btnGo")
@@ -128,6 +132,10 @@ Public Class CalMaintTests
         Assert.Equal("Calmaint, Carl T", b.Text("lblFullName"))
         Assert.Equal("10", b.FormValues()(b.FullName("txtVL")))
         Assert.Equal("8", b.FormValues()(b.FullName("txtSL")))
+        b.Post("btnUpdate", New Dictionary(Of String, String) From {{"txtVL", "ten"}})            ' not a number: the error shows, nothing is saved
+        Dim alert = Regex.Match(b.Html, "SendAlertJS\('Error','((?:[^'\\]|\\.)*)','warning'\);")
+        Assert.Contains("""ten""", Regex.Unescape(alert.Groups(1).Value))
+        Assert.Equal(10D, CDec(Db.Scalar("SELECT VL FROM LeaveBal WHERE EmpCode = 'CMT02'")))
         b.Post("btnUpdate", New Dictionary(Of String, String) From {{"txtVL", "12.5"}})
         Assert.Contains("Record saved!", b.Html)
         Assert.Equal(12.5D, CDec(Db.Scalar("SELECT VL FROM LeaveBal WHERE EmpCode = 'CMT02'")))

@@ -166,6 +166,9 @@ Public Class CheckingTests
         b.Post("btnProceed", New Dictionary(Of String, String) From {{"cmbHRStatus", "AP"}, {"txtHRRemarks", " "}})
         Assert.Equal("Please enter your remarks.", b.Text("lblerrHRRemarks"))
         Assert.Contains("modDetailsFiledLeave').modal('show')", b.Html)
+        b.Post("btnProceed", New Dictionary(Of String, String) From {{"cmbHRStatus", "AP"}, {"txtHRRemarks", New String("x"c, 301)}})
+        Assert.DoesNotContain("Leave has been processed", b.Html)                     ' too long for the column: the update failed
+        Assert.Contains("modDetailsFiledLeave').modal('show')", b.Html)
         Assert.Equal(DBNull.Value, Db.Scalar("SELECT HRStatus FROM LeaveH WHERE RowID = @p1", id))
         Assert.Equal(0L, Db.Scalar("SELECT count(*) FROM eLeave_Logs WHERE LogDesc LIKE @p1", "%HRowID : " & id))
     End Sub

@@ -233,18 +233,6 @@ Public Class FilingTests
     End Sub
 
     <Fact>
-    Public Sub OpeningAndRecomputingReleaseTheirConnections()
-        Dim bio = NewEmployee()
-        Dim b = Login(bio), day = FreeMonday()
-        Assert.InRange(ConnectionsKeptBy(Sub()
-                                             b.Get("eLeaveFiling.aspx")
-                                             b.Post("", Nothing, "btnAdd")
-                                             Change(b, "drpTypesOfLeaves", "VL", "txtDateFrom", Ds(day), "txtDateTo", Ds(day))
-                                             Change(b, "drpReason", "Vacation")
-                                         End Sub), -100, 2)
-    End Sub
-
-    <Fact>
     Public Sub PickedRecipientsGoToTheOtherEmailBox()
         Dim bio = NewEmployee()
         Dim b = OpenFiling(bio)

@@ -193,7 +193,7 @@ Public Class ReportTests
 
         b.Post("", Nothing, "btnDownload")
         Assert.DoesNotContain("<form", b.Html)
-        Assert.Equal("03/31/2033", Assert.Single(Grid(b.Html, "grdArchive").Rows).Cells(0))
+        Assert.Equal(31, Grid(b.Html, "grdArchive").Rows.Count)              ' every day, not only the page shown
     End Sub
 
     ' Row colours: late (time in after the schedule), holiday (wins over late), leave (an approved leave day or an

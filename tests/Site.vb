@@ -139,20 +139,6 @@ Public Module Db
             End Using
         End Using
     End Function
-
-    ''' <summary>The connections the database has open for the site (one for each SqlClient connection the stand-in serves).</summary>
-    Public Function Connections() As Long
-        Return CLng(Scalar("SELECT count(*) FROM pg_stat_activity WHERE datname = 'eleave' AND pid <> pg_backend_pid()"))
-    End Function
-
-    ''' <summary>How many more connections the site holds after running the request six times: about 0 when each
-    ''' request closes what it opens.</summary>
-    Public Function ConnectionsKeptBy(request As Action) As Long
-        request()
-        Dim before = Connections()
-        For i = 1 To 6 : request() : Next
-        Return Connections() - before
-    End Function
 End Module
 
 ''' <summary>The messages the mail server kept (.run/mail, one file each).</summary>

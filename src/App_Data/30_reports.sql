@@ -32,8 +32,8 @@ $$;
 
 -- Leave history: leaves filed (DateFiled) from FromDate to ToDate ('MM/dd/yyyy'), of one employee (EmpCode or
 -- biocode; 'ALL' or '' = everyone), of one leave type (Status = a LeaveCode) or, for 'ALL', every type but
--- only approved and not disapproved leaves. 38 columns read by position: 0-18 shown (11 full remarks for the
--- download, 12 the remarks the page cuts to 100 characters from 30), 19-37 hidden copies.
+-- only approved and not disapproved leaves. 39 columns read by position: 0-18 shown (11 full remarks for the
+-- download, 12 the remarks the page cuts to 100 characters from 30), 19-38 hidden copies.
 CREATE FUNCTION sp_RepLeaveHistory(EmpCode varchar, Status varchar, FromDate varchar, ToDate varchar)
 RETURNS TABLE ("Company" varchar, "Emp Code" varchar, "Date Filed" varchar, "Employee" varchar,
                "Leave Type" varchar, "From" varchar, "To" varchar, "Days" float8, "Deduction" float8,
@@ -43,7 +43,8 @@ RETURNS TABLE ("Company" varchar, "Emp Code" varchar, "Date Filed" varchar, "Emp
                h_company varchar, h_empcode varchar, h_datefiled varchar, h_employee varchar, h_leavecode varchar,
                h_from varchar, h_to varchar, h_days float8, h_deduction float8, h_reason varchar,
                h_officer varchar, h_remarks varchar, h_status varchar, h_deducted varchar, h_cancelled varchar,
-               h_chargetovl varchar, h_hrremarks varchar, h_iosremarks varchar, h_managersremarks varchar)
+               h_chargetovl varchar, h_hrprocessedby varchar, h_hrremarks varchar, h_iosremarks varchar,
+               h_managersremarks varchar)
 LANGUAGE sql STABLE AS $$
   SELECT c.CompName, e.EmpCode, to_char(h.DateFiled, 'MM/DD/YYYY'), x.full_name, l.LeaveDesc,
          to_char(h.LeaveDateFrom, 'MM/DD/YYYY'), to_char(h.LeaveDateTo, 'MM/DD/YYYY'),
@@ -52,7 +53,7 @@ LANGUAGE sql STABLE AS $$
          c.CompName, e.EmpCode, to_char(h.DateFiled, 'MM/DD/YYYY HH24:MI'), x.full_name, h.LeaveCode,
          to_char(h.LeaveDateFrom, 'MM/DD/YYYY'), to_char(h.LeaveDateTo, 'MM/DD/YYYY'),
          h.LeaveConsumed::float8, h.DaysDeductible::float8, x.reason, x.officer, x.remarks, x.status, x.deducted,
-         x.cancelled, x.chargetovl, h.HRRemarks, h.ApproverRemarks, h.EndorserRemarks
+         x.cancelled, x.chargetovl, x.hrby, h.HRRemarks, h.ApproverRemarks, h.EndorserRemarks
   FROM LeaveH h
   JOIN hr.Employees e ON e.EmpCode = h.EmpCode
   LEFT JOIN hr.Companies c ON c.CompCode = e.CompCode

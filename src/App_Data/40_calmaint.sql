@@ -10,14 +10,13 @@ CREATE FUNCTION calmaint_leave_shown(h LeaveH) RETURNS boolean LANGUAGE sql IMMU
   SELECT NOT h.Cancelled AND h.Status <> 'Disapproved' AND h.Status2 <> 'Disapproved'
 $$;
 
--- The leaves that touch a month (1-12) of a year. start/end are the first and last leave day (yyyy-mm-dd);
--- the page puts start, end and name into a comma-separated script literal, so name holds no ',' or '''.
+-- The leaves that touch a month (1-12) of a year. start/end are the first and last leave day (yyyy-mm-dd).
 CREATE FUNCTION sp_Leave_Schedules_All(pMonth int, pYear int)
 RETURNS TABLE (RowID int, CompCode varchar, LeaveCode varchar, start varchar, "end" varchar, name varchar)
 LANGUAGE sql STABLE AS $$
   SELECT h.RowID, e.CompCode, h.LeaveCode,
          to_char(h.LeaveDateFrom, 'YYYY-MM-DD')::varchar, to_char(h.LeaveDateTo, 'YYYY-MM-DD')::varchar,
-         translate(e.EmpFName || ' ' || e.EmpLName || ' - ' || l.LeaveDesc, ',''', ' ')::varchar
+         (e.EmpFName || ' ' || e.EmpLName || ' - ' || l.LeaveDesc)::varchar
   FROM LeaveH h JOIN hr.Employees e ON e.EmpCode = h.EmpCode JOIN Leave l ON l.LeaveCode = h.LeaveCode
   WHERE calmaint_leave_shown(h)
     AND h.LeaveDateFrom < make_date(pYear, pMonth, 1) + interval '1 month'
