@@ -133,6 +133,7 @@ Partial Class eLeave
                             lblWeekendDateTo.Visible = True
                         End If
                     End If
+                    objRs2.Close()
 
                 End If
 
@@ -296,6 +297,7 @@ Partial Class eLeave
                 strSQLqueryString = "EXEC [sp_ComputeLeaveDeduction] ?, ?, ?, ?, ?, ?, ?"
                 ' Argument order must match the procedure's parameter order. Charge-to-VL is
                 ' passed as "True" or "False".
+                objRs2.Close()
                 objRs2 = ExecuteCommand(strSQLqueryString, Session("Biocode"), dtfrom & " " & TF, dtTo & " " & TT, drpTypesOfLeaves.SelectedValue.ToString(), chkChargeToVL.Checked.ToString(), drpWithLunchBreak.SelectedValue, drpElecBreakTime.SelectedValue)
 
                 Dim PerDayDeductible As ArrayList = New ArrayList
@@ -427,6 +429,7 @@ Partial Class eLeave
                     ' Only the first row is read, so at most one of the two break sections is
                     ' toggled on each pass.
                     strSQLqueryString = "EXEC sp_Display_dvDropDown ?, ?, ?, ?"
+                    objRs2.Close()
                     objRs2 = ExecuteCommand(strSQLqueryString, Session("Biocode"), dtfrom & " " & TF, dtTo & " " & TT, drpTypesOfLeaves.SelectedValue.ToString())
 
                     If Not objRs2.EOF Then
@@ -446,6 +449,7 @@ Partial Class eLeave
 
 
                     End If
+                    objRs2.Close()
                 Else
 
                     ' With no deduction rows, consumed, balance and deductible all fall back to
