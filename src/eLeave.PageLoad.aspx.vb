@@ -324,7 +324,7 @@ Partial Public Class eLeave
             InitObjs()
             ' The modal is reopened from a startup script because the postback reloads the page
             ' with the modal closed.
-            ClientScript.RegisterStartupScript(Me.[GetType](), "Show", "<script> $('#modFileLeave').modal('show');</script>")
+            ClientScript.RegisterStartupScript(Me.GetType(), "Show", "<script> $('#modFileLeave').modal('show');</script>")
         Catch ex As Exception
             CatchErrors()
         End Try
