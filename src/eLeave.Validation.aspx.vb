@@ -9,8 +9,6 @@ Partial Class eLeave
         Try
             CheckFields = True
             Dim msg As String = "<span class='fa fa-exclamation-circle'></span>&nbsp;"
-            Dim varMsgStartTime As String = ""
-            Dim varMsgEndTime As String = ""
 
             ' Each branch stops at the first date error, so only one date message shows at a time.
             If txtDateFrom.Text = "" Then
