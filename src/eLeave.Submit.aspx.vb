@@ -321,8 +321,6 @@ Partial Public Class eLeave
             If Not Me.SignatureUploader.HasFile Then
                 Dim img() As Byte = Nothing
 
-                Dim UTF8Enc As System.Text.UTF8Encoding = New System.Text.UTF8Encoding(True)
-
                 ' Convert.FromBase64String needs bare base64. A "data:image/png;base64," prefix or
                 ' an empty value throws, and the Catch turns that into False.
                 img = System.Convert.FromBase64String(Me.byteImgSignature.Value)
