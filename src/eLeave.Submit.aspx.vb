@@ -331,9 +331,6 @@ Partial Public Class eLeave
                     Using bw As BinaryWriter = New BinaryWriter(fs)
                         bw.Write(img)
                         bw.Close()
-                        If File.Exists(SignatureDirectory) Then
-                            Dim NewFile As New FileInfo(SignatureDirectory)
-                        End If
                         ' A decoded image of 2483 bytes or fewer counts as invalid, but the file
                         ' is still written.
                         If img.Length <= 2483 Then
