@@ -312,7 +312,7 @@ Partial Public Class eLeave
     ''' Returns True without checking anything when a file was uploaded. Only the drawn pad data in
     ''' the hidden field is decoded and judged.
     ''' </summary>
-    Private Function SignaturePADConvertPNG(ByVal SignatureDirectory As String, Optional SignatureValidating As Boolean = False) As Boolean
+    Private Function SignaturePADConvertPNG(ByVal SignatureFilePath As String, Optional SignatureValidating As Boolean = False) As Boolean
         Dim SignatureIsValid As Boolean
 
         Try
@@ -327,7 +327,7 @@ Partial Public Class eLeave
 
                 ' FileMode.Create truncates any file already at this path. So even a
                 ' validation-only call overwrites an existing signature before deleting it.
-                Using fs As FileStream = New FileStream(SignatureDirectory, System.IO.FileMode.Create)
+                Using fs As FileStream = New FileStream(SignatureFilePath, System.IO.FileMode.Create)
                     Using bw As BinaryWriter = New BinaryWriter(fs)
                         bw.Write(img)
                         bw.Close()
@@ -342,8 +342,8 @@ Partial Public Class eLeave
                 ' In validation mode the file is written only to be judged and is then removed, so
                 ' nothing is left on disk.
                 If SignatureValidating Then
-                    If File.Exists(SignatureDirectory) Then
-                        File.Delete(SignatureDirectory)
+                    If File.Exists(SignatureFilePath) Then
+                        File.Delete(SignatureFilePath)
                     End If
                 End If
             End If
