@@ -30,7 +30,7 @@ Partial Public Class eLeave
             Dim crRow As DataRow = Nothing
             Dim dt, dtCancel As New DataTable
             Dim query As String
-            Dim entityLName As String
+            Dim superiorName As String
 
             ' Single quotes are doubled so the code can sit inside the quoted literal.
             query = "EXEC sp_GetEmployeeInfo '" & Session("BioCode").ToString.Replace("'", "''") & "'"
@@ -39,9 +39,9 @@ Partial Public Class eLeave
             ' Reads the first row only. An empty result makes these field reads throw, and the
             ' Catch handles it.
             gEmpName = rs("EmpName").Value
-            entityLName = rs("Superior Name").Value
+            superiorName = rs("Superior Name").Value
 
-            lblAddress.Text = "Dear " & Trim(entityLName) & ","
+            lblAddress.Text = "Dear " & Trim(superiorName) & ","
             lblReminder.Text = "The following message will be sent to your Immediate Superior. You may click <strong style='color: steelblue;'>Send</strong> to continue or <strong style='color: steelblue;'>Cancel</strong> to go back to the previous window."
 
             If ViewState("ShiftMode") = True Then
