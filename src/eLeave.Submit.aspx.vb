@@ -28,7 +28,7 @@ Partial Public Class eLeave
 
         Try
             Dim crRow As DataRow = Nothing
-            Dim dt, dtCancel As New DataTable
+            Dim dt, dtTransfer As New DataTable
             Dim query As String
             Dim superiorName As String
 
@@ -70,9 +70,9 @@ Partial Public Class eLeave
                 lblTransferTo.Visible = True
                 lblEName.Text = "<span style='font-weight: lighter;'> Modification of your leave</span>"
 
-                ' Copied before any row is added, so dtCancel gets the same columns and starts
+                ' Copied before any row is added, so dtTransfer gets the same columns and starts
                 ' empty.
-                dtCancel = dt.Copy
+                dtTransfer = dt.Copy
 
                 ' In shift mode the main grid shows the original date and the second grid shows
                 ' the transfer date. Both rows use the same time, deduction, reason and remarks.
@@ -91,22 +91,22 @@ Partial Public Class eLeave
 
                 dt.Rows.Add(cancelData)
 
-                Dim importData As DataRow = dtCancel.NewRow
-                importData("Date") = CDate(ViewState("TransferDate")).ToString(Session("dtFormat2").ToString)
-                importData("Leave Type") = ViewState("LeaveCode") & IIf(checkLateFiling(Trim(ViewState("LeaveCode")) & "", CDate(ViewState("TransferDate")).ToString(Session("dtFormat2").ToString), "") <> 0, " (Late Filing)", "")
-                importData("From") = CStr(ViewState("LeaveTime")).Trim.Split("-")(0)
-                importData("To") = CStr(ViewState("LeaveTime")).Trim.Split("-")(1)
-                importData("No. of Days") = ViewState("LeaveDeduct")
-                importData("Reason") = ViewState("LeaveReason")
-                importData("Remarks") = ViewState("LeaveRemarks")
+                Dim transferData As DataRow = dtTransfer.NewRow
+                transferData("Date") = CDate(ViewState("TransferDate")).ToString(Session("dtFormat2").ToString)
+                transferData("Leave Type") = ViewState("LeaveCode") & IIf(checkLateFiling(Trim(ViewState("LeaveCode")) & "", CDate(ViewState("TransferDate")).ToString(Session("dtFormat2").ToString), "") <> 0, " (Late Filing)", "")
+                transferData("From") = CStr(ViewState("LeaveTime")).Trim.Split("-")(0)
+                transferData("To") = CStr(ViewState("LeaveTime")).Trim.Split("-")(1)
+                transferData("No. of Days") = ViewState("LeaveDeduct")
+                transferData("Reason") = ViewState("LeaveReason")
+                transferData("Remarks") = ViewState("LeaveRemarks")
 
-                dtCancel.Rows.Add(importData)
+                dtTransfer.Rows.Add(transferData)
 
 
                 With grdLeaveFiled2
                     .Visible = True
                     .DataSource = Nothing
-                    .DataSource = dtCancel
+                    .DataSource = dtTransfer
                     .DataBind()
                 End With
 
