@@ -244,27 +244,27 @@ Partial Public Class eLeave
             End If
         ElseIf Mode.ToUpper = "DELETE" Then
             Dim strLeave As String
-            Dim oCmd As ADODB.Recordset
+            Dim rsDetails As ADODB.Recordset
 
             strLeave = ""
             strLeave = "SELECT * FROM [dbo].fn_ViewLeaveDetail () WHERE LeaveHID = " & CInt(ViewState("pRowID").ToString)
-            oCmd = dbConn.Execute(strLeave)
+            rsDetails = dbConn.Execute(strLeave)
 
             ' ADODB RecordCount is -1 when the cursor cannot report a count. That falls into the
             ' single-date branch below.
-            numberOfWorkingDays = oCmd.RecordCount
+            numberOfWorkingDays = rsDetails.RecordCount
 
             If numberOfWorkingDays <= 1 Then
-                dateFrom = oCmd.Fields("Date").Value
+                dateFrom = rsDetails.Fields("Date").Value
                 result = dateFrom.ToString("MMM dd, yyyy")
             Else
-                dateFrom = oCmd.Fields("Date").Value
-                oCmd.MoveLast()
-                dateTo = oCmd.Fields("Date").Value
+                dateFrom = rsDetails.Fields("Date").Value
+                rsDetails.MoveLast()
+                dateTo = rsDetails.Fields("Date").Value
 
                 result = dateFrom.ToString("MMM dd, yyyy") & " to " & dateTo.ToString("MMM dd, yyyy")
             End If
-            oCmd.Close()
+            rsDetails.Close()
         Else
             Dim dtFrom As TextBox = txtDateFrom
             Dim dtTo As TextBox = txtDateTo
