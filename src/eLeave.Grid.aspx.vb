@@ -20,10 +20,10 @@ Partial Class eLeave
         Dim strsqlClock As String = Nothing
         Dim dtsData As New DataSet
 
-        ' Despite its name, this holds the sort direction, not the column. Only its first letter
+        ' This holds the sort direction, not the column. Only its first letter
         ' is checked below: anything starting with "D" or "d" sorts descending, and everything
         ' else sorts ascending.
-        Dim vSortExpression As String = GridViewSortDirection.ToString
+        Dim vGridSortDirection As String = GridViewSortDirection.ToString
         Dim vSortDirection As String
         ' Session("SortExpr") must be set before this runs, because ToString is called outside the
         ' Try. An empty value means the default newest-first order by RowID.
@@ -40,7 +40,7 @@ Partial Class eLeave
                     " Order By RowID Desc"
                 Else
 
-                    If UCase(Left(vSortExpression, 1)) = "D" Then
+                    If UCase(Left(vGridSortDirection, 1)) = "D" Then
                         vSortDirection = " DESC"
                     Else
                         vSortDirection = " ASC"
