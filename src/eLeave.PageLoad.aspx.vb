@@ -167,10 +167,9 @@ Partial Public Class eLeave
                 .CommandType = CommandTypeEnum.adCmdStoredProc
 
                 ' ADO binds stored procedure parameters by position here, so the Append order must
-                ' match the procedure's parameter order. Approve1_B sets the size, 10 characters,
-                ' for the code fields.
-                .Parameters.Append(.CreateParameter("@pEmpCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
-                .Parameters.Append(.CreateParameter("@pLeaveCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                ' match the procedure's parameter order.
+                .Parameters.Append(.CreateParameter("@pEmpCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
+                .Parameters.Append(.CreateParameter("@pLeaveCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pLeaveDateFrom", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pLeaveDateTo", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pAMPMFrom", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 2))
@@ -179,9 +178,9 @@ Partial Public Class eLeave
                 .Parameters.Append(.CreateParameter("@pLeaveHrsTo", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 5))
                 .Parameters.Append(.CreateParameter("@pLeaveConsumed", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pDaysDeductible", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput))
-                .Parameters.Append(.CreateParameter("@pOfficer", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pOfficer", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pOfficerEmail", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 50))
-                .Parameters.Append(.CreateParameter("@pOfficer2", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pOfficer2", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pOfficerEmail2", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 50))
                 .Parameters.Append(.CreateParameter("@pOtherEmail", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 150))
                 .Parameters.Append(.CreateParameter("@pRemarks", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 300))
@@ -221,12 +220,12 @@ Partial Public Class eLeave
                 .CommandText = "sp_LeaveD_Insert"
                 .CommandType = CommandTypeEnum.adCmdStoredProc
 
-                .Parameters.Append(.CreateParameter("@pEmpCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
-                .Parameters.Append(.CreateParameter("@pLeaveCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pEmpCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
+                .Parameters.Append(.CreateParameter("@pLeaveCode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pRemarks", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 300))
                 .Parameters.Append(.CreateParameter("@pDate", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput))
-                .Parameters.Append(.CreateParameter("@pTimeFrom", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
-                .Parameters.Append(.CreateParameter("@pTimeTo", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pTimeFrom", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
+                .Parameters.Append(.CreateParameter("@pTimeTo", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pDeduct", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pApprove", DataTypeEnum.adBoolean, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pReason", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 1000))
@@ -235,7 +234,7 @@ Partial Public Class eLeave
                 .Parameters.Append(.CreateParameter("@pLeaveHID", DataTypeEnum.adInteger, ParameterDirectionEnum.adParamInput, 0))
 
 
-                .Parameters.Append(.CreateParameter("@pBiocode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pBiocode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pPerDayConsumed", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pErrMsg", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamOutput, 300))
             End With
@@ -244,9 +243,9 @@ Partial Public Class eLeave
                 .ActiveConnection = dbConn
                 .CommandText = "sp_UploadFiles_Insert"
                 .CommandType = CommandTypeEnum.adCmdStoredProc
-                .Parameters.Append(.CreateParameter("@pBiocode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pBiocode", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pFileName", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 300))
-                .Parameters.Append(.CreateParameter("@pSize", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, Approve1_B))
+                .Parameters.Append(.CreateParameter("@pSize", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pFrom", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pTo", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput))
                 .Parameters.Append(.CreateParameter("@pErrMsg", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamOutput, 300))
