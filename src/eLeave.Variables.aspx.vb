@@ -34,13 +34,9 @@ Partial Public Class eLeave
     Dim gCode As Integer = 7
     Dim gFrom As Integer = 8
     Dim gTo As Integer = 9
-    ''' <summary>
-    ''' These three take their values from shared constants rather than literals, so changing those
-    ''' constants moves these columns too.
-    ''' </summary>
-    Dim gDays As Integer = Approve1_B
-    Dim gDeduction As Integer = LeaveDID_B
-    Dim gLeaveType As Integer = EmpCode_B
+    Dim gDays As Integer = 10
+    Dim gDeduction As Integer = 11
+    Dim gLeaveType As Integer = 12
     Dim gOfficer As Integer = 13
     Dim gEmail As Integer = 14
     Dim gCC As Integer = 15
