@@ -9,7 +9,7 @@ Imports System.Math
 Partial Class eLeave
     Inherits System.Web.UI.Page
 
-    Protected Sub DropDownList1_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Protected Sub LeaveFormInput_Changed(sender As Object, e As EventArgs)
         Try
 
             Dim objRs2 As New ADODB.Recordset

@@ -242,7 +242,7 @@
                     <div class="row">
                         <div class="col-sm-4 form-group">
                             <label>Leave type</label>
-                            <asp:DropDownList ID="drpTypesOfLeaves" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+                            <asp:DropDownList ID="drpTypesOfLeaves" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" />
                             <span id="lblerrTypesOfLeaves" runat="server" class="err" visible="false">REQUIRED FIELD</span>
                             <span id="lblLateFiling" runat="server" class="err" visible="false">Late filing: this leave is filed less than the required days ahead.</span>
                             <span id="lblDuplicateTypesOfLeaves" runat="server" class="err" visible="false">You already have a leave on these dates.</span>
@@ -256,11 +256,11 @@
                         <div class="col-sm-4 form-group">
                             <label>From</label>
                             <div class="input-group">
-                                <asp:TextBox ID="txtDateFrom" runat="server" CssClass="form-control" placeholder="MM/DD/YYYY" AutoPostBack="true" OnTextChanged="DropDownList1_SelectedIndexChanged" />
+                                <asp:TextBox ID="txtDateFrom" runat="server" CssClass="form-control" placeholder="MM/DD/YYYY" AutoPostBack="true" OnTextChanged="LeaveFormInput_Changed" />
                                 <span id="dtpFrom" runat="server" class="input-group-addon"><span class="fa fa-calendar"></span></span>
                             </div>
-                            <asp:DropDownList ID="drpFHours" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" /> :
-                            <asp:DropDownList ID="drpFMinutes" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+                            <asp:DropDownList ID="drpFHours" runat="server" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" /> :
+                            <asp:DropDownList ID="drpFMinutes" runat="server" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" />
                             <span id="lblerrDateFrom" runat="server" class="err" visible="false">REQUIRED FIELD</span>
                             <span id="lblInvalidDateFrom" runat="server" class="err" visible="false">Invalid date.</span>
                             <span id="lblWeekendDateFrom" runat="server" class="err" visible="false">The From date falls on a weekend.</span>
@@ -269,11 +269,11 @@
                         <div class="col-sm-4 form-group">
                             <label>To</label>
                             <div class="input-group">
-                                <asp:TextBox ID="txtDateTo" runat="server" CssClass="form-control" placeholder="MM/DD/YYYY" AutoPostBack="true" OnTextChanged="DropDownList1_SelectedIndexChanged" />
+                                <asp:TextBox ID="txtDateTo" runat="server" CssClass="form-control" placeholder="MM/DD/YYYY" AutoPostBack="true" OnTextChanged="LeaveFormInput_Changed" />
                                 <span id="dtpTo" runat="server" class="input-group-addon"><span class="fa fa-calendar"></span></span>
                             </div>
-                            <asp:DropDownList ID="drpTHours" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" /> :
-                            <asp:DropDownList ID="drpTMinutes" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+                            <asp:DropDownList ID="drpTHours" runat="server" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" /> :
+                            <asp:DropDownList ID="drpTMinutes" runat="server" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" />
                             <span id="lblerrDateTo" runat="server" class="err" visible="false">REQUIRED FIELD</span>
                             <span id="lblInvalidDateTo" runat="server" class="err" visible="false">The To date is before the From date.</span>
                             <span id="lblWeekendDateTo" runat="server" class="err" visible="false">The To date falls on a weekend.</span>
@@ -284,24 +284,24 @@
                     <div class="row">
                         <div class="col-sm-4 form-group">
                             <label>Reason</label>
-                            <asp:DropDownList ID="drpReason" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+                            <asp:DropDownList ID="drpReason" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" />
                             <span id="lblerrReason" runat="server" class="err" visible="false">REQUIRED FIELD</span>
                         </div>
                         <div id="dvWithLunchBreak" runat="server" class="col-sm-4 form-group" visible="false">
                             <label>Lunch break</label>
-                            <asp:DropDownList ID="drpWithLunchBreak" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged">
+                            <asp:DropDownList ID="drpWithLunchBreak" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed">
                                 <asp:ListItem Value="1" Text="With lunch break" />
                                 <asp:ListItem Value="0" Text="Without lunch break" />
                             </asp:DropDownList>
                         </div>
                         <div id="dvElecBreakTime" runat="server" class="col-sm-4 form-group" visible="false">
                             <label>Lunch break time</label>
-                            <asp:DropDownList ID="drpElecBreakTime" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+                            <asp:DropDownList ID="drpElecBreakTime" runat="server" CssClass="form-control" AutoPostBack="true" OnSelectedIndexChanged="LeaveFormInput_Changed" />
                             <span id="lblerrdvElecBreakTime" runat="server" class="err" visible="false">REQUIRED FIELD</span>
                         </div>
                         <div id="dvChargeToVL" runat="server" class="col-sm-4 form-group" visible="false">
                             <div id="swtApprove" runat="server" class="checkbox">
-                                <asp:CheckBox ID="chkChargeToVL" runat="server" Text="Charge to VL" AutoPostBack="true" OnCheckedChanged="DropDownList1_SelectedIndexChanged" />
+                                <asp:CheckBox ID="chkChargeToVL" runat="server" Text="Charge to VL" AutoPostBack="true" OnCheckedChanged="LeaveFormInput_Changed" />
                             </div>
                             <span id="lblChargeToVLNoCredit" runat="server" class="err" visible="false">Nothing to charge to VL.</span>
                         </div>
