@@ -114,8 +114,8 @@ Partial Class eLeave
                     lblInvalidDateTo.Style.Add("display", "none")
                 End If
 
-                Dim cdblty As Date
-                Dim dblty As Date
+                Dim firstDay As Date
+                Dim lastDay As Date
 
                 ' The weekend check applies to every type except ML, PL, EMLL and MCW, and only
                 ' when the employee has no flexible working hour row. It only shows a warning and
@@ -124,12 +124,12 @@ Partial Class eLeave
                     strSQLqueryString = "SELECT * FROM fn_Employee_FlexibleWorkingHour () WHERE BioCode = ?"
                     objRs2 = ExecuteCommand(strSQLqueryString, Session("Biocode"))
                     If objRs2.EOF Then
-                        cdblty = CDate(txtDateFrom.Text)
-                        If cdblty.DayOfWeek = DayOfWeek.Saturday Or CDate(txtDateFrom.Text).DayOfWeek = DayOfWeek.Sunday Then
+                        firstDay = CDate(txtDateFrom.Text)
+                        If firstDay.DayOfWeek = DayOfWeek.Saturday Or CDate(txtDateFrom.Text).DayOfWeek = DayOfWeek.Sunday Then
                             lblWeekendDateFrom.Visible = True
                         End If
-                        dblty = CDate(txtDateTo.Text)
-                        If dblty.DayOfWeek = DayOfWeek.Saturday Or dblty.DayOfWeek = DayOfWeek.Sunday Then
+                        lastDay = CDate(txtDateTo.Text)
+                        If lastDay.DayOfWeek = DayOfWeek.Saturday Or lastDay.DayOfWeek = DayOfWeek.Sunday Then
                             lblWeekendDateTo.Visible = True
                         End If
                     End If
@@ -157,14 +157,14 @@ Partial Class eLeave
                 TF = drpFHours.SelectedValue & ":" & drpFMinutes.SelectedValue
                 TT = drpTHours.SelectedValue & ":" & drpTMinutes.SelectedValue
                 Dim NoOfDates As Integer
-                Dim dbltyDateDateAppFrom As Date
-                Dim dbltyDateDateAppTo As Date
+                Dim appDateFrom As Date
+                Dim appDateTo As Date
 
-                dbltyDateDateAppFrom = CDate(txtDateFrom.Text).ToString(Session("dtFormat"))
-                dbltyDateDateAppTo = CDate(txtDateTo.Text).ToString(Session("dtFormat"))
+                appDateFrom = CDate(txtDateFrom.Text).ToString(Session("dtFormat"))
+                appDateTo = CDate(txtDateTo.Text).ToString(Session("dtFormat"))
                 ' The result is 0 when both dates fall on the same day, and it goes negative if To
                 ' comes before From.
-                NoOfDates = DateDiff(DateInterval.Day, dbltyDateDateAppFrom, dbltyDateDateAppTo, VB.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                NoOfDates = DateDiff(DateInterval.Day, appDateFrom, appDateTo, VB.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                 ' Hours and minutes are compared as "HH:mm" strings. This works as a time
                 ' comparison only while the dropdown values stay two-digit, for example "08:00" >=
                 ' "08:00". The check only runs when From and To are the same day.
