@@ -359,15 +359,15 @@ Partial Public Class eLeave
     Protected Sub Attachments_RowDataBound(sender As Object, e As GridViewRowEventArgs)
         Try
             If e.Row.RowType = DataControlRowType.DataRow Or e.Row.RowType = DataControlRowType.Header Then
-                e.Row.Cells(2).Visible = False
-                e.Row.Cells(3).Visible = False
-                e.Row.Cells(6).Visible = False
-                e.Row.Cells(7).Visible = False
+                e.Row.Cells(AtchBiocode).Visible = False
+                e.Row.Cells(AtchUploaddate).Visible = False
+                e.Row.Cells(AtchRowID).Visible = False
+                e.Row.Cells(AtchFrom).Visible = False
                 e.Row.Cells(8).Visible = False
 
                 ' Cell 1 is shown only while the leave status is PENDING.
                 If Not CStr(Session("LeaveStatus")).ToUpper = "PENDING" Then
-                    e.Row.Cells(1).Visible = False
+                    e.Row.Cells(AtchDelete).Visible = False
                 End If
             End If
 
@@ -375,7 +375,7 @@ Partial Public Class eLeave
                 ' Hidden cells still carry their text. Cells 2, 8 and 4 give the folder, start
                 ' date and file name of the stored upload. The date must use the same
                 ' Session("dtFormat") as at upload time.
-                e.Row.Cells(0).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(e.Row.Cells(2).Text) & "" & "" & "/" & CDate(e.Row.Cells(8).Text).ToString(Session("dtFormat")) & "" & "/" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(e.Row.Cells(4).Text))) & "" & "');return false")
+                e.Row.Cells(AtchView).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(e.Row.Cells(AtchBiocode).Text) & "" & "" & "/" & CDate(e.Row.Cells(8).Text).ToString(Session("dtFormat")) & "" & "/" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(e.Row.Cells(AtchFileName).Text))) & "" & "');return false")
             End If
         Catch ex As Exception
             CatchErrors()

@@ -26,7 +26,7 @@ Partial Class eLeave
 
 		' Column 6 of the attachment grid must hold the control ID, and its text must convert to
 		' Integer.
-		CtrlID = grdAttachment.Rows(e.RowIndex).Cells(6).Text
+		CtrlID = grdAttachment.Rows(e.RowIndex).Cells(AtchRowID).Text
 
 		DataCollected = New ADODB.Recordset
 		FName = ""

@@ -361,8 +361,8 @@ Partial Class eLeave
             Dim datefiled As String
 
             datefiled = Format(CDate(Me.txtFiledDateFrom.Text), Session("dtFormat"))
-            Dim attachment As String = HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(row.Cells(4).Text))) & ""
-            Dim filetype As String = Trim(row.Cells(2).Text) & ""
+            Dim attachment As String = HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(row.Cells(AtchFileName).Text))) & ""
+            Dim filetype As String = Trim(row.Cells(AtchBiocode).Text) & ""
 
             Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "GetPDFFile('js/UploadFiles/" + filetype + "/" + datefiled + "/" + attachment + "');", True)
             ViewPDFPopUp.Show()
