@@ -61,15 +61,15 @@ Partial Class eLeave
 
                         If System.IO.File.Exists(strSaveLocation + "\" + strFileName) Then
                             Dim indexNum As Integer = 1
-                            Dim exists As Boolean = False
+                            Dim saved As Boolean = False
 
-                            While Not exists
+                            While Not saved
                                 If Not System.IO.File.Exists(strSaveLocation + "\(" & CStr(indexNum) & ") " + strFileName) Then
 
                                     Me.fleUpload.SaveAs(strSaveLocation & "/(" & CStr(indexNum) & ") " + strFileName)
 
                                     strFilePath = "(" + CStr(indexNum) + ") " + strFileName
-                                    exists = True
+                                    saved = True
 
                                 Else
                                     indexNum = indexNum + 1
@@ -358,13 +358,13 @@ Partial Class eLeave
 
             Dim row As GridViewRow = CType(CType(e.CommandSource, Control).NamingContainer, GridViewRow)
 
-            Dim datefiled As String
+            Dim dateFrom As String
 
-            datefiled = Format(CDate(Me.txtFiledDateFrom.Text), Session("dtFormat"))
+            dateFrom = Format(CDate(Me.txtFiledDateFrom.Text), Session("dtFormat"))
             Dim attachment As String = HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(Trim(row.Cells(AtchFileName).Text))) & ""
-            Dim filetype As String = Trim(row.Cells(AtchBiocode).Text) & ""
+            Dim strBiocode As String = Trim(row.Cells(AtchBiocode).Text) & ""
 
-            Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "GetPDFFile('js/UploadFiles/" + filetype + "/" + datefiled + "/" + attachment + "');", True)
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "OnClick", "GetPDFFile('js/UploadFiles/" + strBiocode + "/" + dateFrom + "/" + attachment + "');", True)
             ViewPDFPopUp.Show()
 
         End If
