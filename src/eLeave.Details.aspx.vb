@@ -46,9 +46,9 @@ Partial Public Class eLeave
 
                 Session("LeaveStatus") = row.Cells(gStatus).Text
                 ViewState("pRowID") = row.Cells(gID).Text
-                ' Substring throws if the date text is shorter than Approve1_B. LoadDetails is
+                ' Substring throws if the date text is shorter than 10. LoadDetails is
                 ' then skipped and the error goes to CatchErrors.
-                ViewState("DateFiled") = row.Cells(gDateFiled).Text.Substring(0, Approve1_B)
+                ViewState("DateFiled") = row.Cells(gDateFiled).Text.Substring(0, 10)
                 ' LoadDetails reads intLeaveHID from the session, so it must be set before the
                 ' call.
                 Session("intLeaveHID") = row.Cells(gID).Text

@@ -41,10 +41,10 @@ Partial Class eLeave
                 If LeaveTypesUsingTime.Contains(Trim(drpTypesOfLeaves.SelectedValue.ToString.ToUpper)) Then
                     fromtime = drpFHours.SelectedValue + ":" + drpFMinutes.SelectedValue
                     toTime = drpTHours.SelectedValue + ":" + drpTMinutes.SelectedValue
-                    ' The hour is compared with EmpCode_B (12), so 09:30 gives "AM" and 13:05
+                    ' The hour is compared with 12, so 09:30 gives "AM" and 13:05
                     ' gives "PM". A From date and time that cannot be parsed throws here, and the
                     ' Catch below sends it to CatchErrors.
-                    If Convert.ToDateTime(txtDateFrom.Text + " " + fromtime).Hour < EmpCode_B Then
+                    If Convert.ToDateTime(txtDateFrom.Text + " " + fromtime).Hour < 12 Then
                         Amendtime = "AM"
                     Else
                         Amendtime = "PM"
@@ -52,7 +52,7 @@ Partial Class eLeave
                     ' The end time is paired with cutOffDate, the To date already formatted with
                     ' Session("dtFormat"). That session format must therefore be one
                     ' Convert.ToDateTime can parse back.
-                    If Convert.ToDateTime(cutOffDate + " " + toTime).Hour < EmpCode_B Then
+                    If Convert.ToDateTime(cutOffDate + " " + toTime).Hour < 12 Then
                         Amendtime2 = "AM"
                     Else
                         Amendtime2 = "PM"
