@@ -119,7 +119,6 @@ Partial Public Class eLeave
         Dim strSQL As String
         Dim iRow As Integer
         Dim conn As New SqlClient.SqlConnection("Data Source=" & gServerName & ";Integrated Security=False;User ID=" & gDatabaseName & ";pwd=" & Session("eLeave") & ";database=" & gDatabaseName)
-        Dim cmd As New SqlCommand()
         Dim rsData As New ADODB.Recordset
         conn.Open()
         strSQL = "EXEC sp_GetLeaveCodes '" & Replace(Session("EmpCode").ToString, "'", "''") & "'"
@@ -216,7 +215,6 @@ Partial Public Class eLeave
 
     Protected Sub btnFileUpload_Click(sender As Object, e As EventArgs)
         Dim filename As String = ""
-        Dim dtFileToAttachment As New DataTable
         Dim ext As String
         Dim size As Decimal
         Dim dtFrom As String = ""

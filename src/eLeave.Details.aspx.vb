@@ -69,8 +69,6 @@ Partial Public Class eLeave
     Protected Sub LoadDetails()
         Try
             dbConn.BeginTrans()
-            Dim DT As New DataTable()
-            Dim row As DataRow = Nothing
             Dim sSQL As String
             Dim da As SqlClient.SqlDataAdapter
             Dim cmdLeave As SqlClient.SqlCommand
@@ -335,7 +333,6 @@ Partial Public Class eLeave
                 gApprover2 = GetOfficerName(rsR.Fields("Officer2").Value)
                 gApproverMail = rsR.Fields("OfficerEmail").Value
                 gApproverMail2 = rsR.Fields("OfficerEmail2").Value
-                Dim gEmailDefault = txtSuprEmail.Text
                 Dim gHRmanager = Session("HRMgr").ToString()
                 Dim gHRMail = Session("HRStaff").ToString()
                 gEmailSubj = ""

@@ -196,13 +196,7 @@ Partial Class eLeave
                     Else
 
                         'logic saving attachments
-                        Dim fileNameBarrowerSignatureImg As String = ""
-                        Dim str_filename As String = ""
-                        Dim physicalPathBarrowerSignatureImg As String = ""
-
                         If strExtension.ToLower = ".png" Then
-                            fileNameBarrowerSignatureImg = SignatureUploader.FileName
-
                             SignatureUploader.SaveAs(SystemDirectory)
                         End If
                     End If
