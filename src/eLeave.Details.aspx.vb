@@ -215,7 +215,6 @@ Partial Public Class eLeave
         Else
             CheckExistSignature = False
         End If
-        CheckExistSignature = CheckExistSignature
     End Function
     ''' <summary>
     ''' Columns before index 4 are never matched. Because 0 is returned for a non-header row or for
