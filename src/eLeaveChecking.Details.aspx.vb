@@ -60,7 +60,6 @@ Partial Public Class eLeaveChecking
             Dim da As New SqlDataAdapter
             Dim ds As New DataSet
             Dim dt As New DataTable
-            Dim sdr As OleDbDataAdapter = New OleDbDataAdapter
 
             ' This row id names the signature files and fills the attachment RowIndex column.
             RowIndex = Session("intLeaveHID")
@@ -312,7 +311,6 @@ Partial Public Class eLeaveChecking
         Dim newRow As DataRow = Nothing
         Dim rs As ADODB.Recordset
         Dim SQL As String
-        Dim EmpArray As ArrayList = New ArrayList
 
         dt = New DataTable
         newRow = dt.NewRow()

@@ -265,7 +265,6 @@ Partial Class eLeaveChecking
                 ' Mails go out only for the DISPUTE status, matched on the displayed item text in
                 ' upper case, not on its value.
                 If vParameter = "DISPUTE" Then
-                    Dim Recipient As String = ""
                     Dim LStr As String
                     LStr = "EXEC [sp_SendPanelToEmail] ?, 0"
                     Dim eRecordset = New ADODB.Recordset
