@@ -52,11 +52,9 @@ Partial Class eLeaveChecking
     End Function
     Protected Sub grdLeave_Sorting(sender As Object, e As GridViewSortEventArgs) Handles grdLeave.Sorting
         Try
-            Dim gcSorted As String
             ' Brackets let sort columns whose names contain spaces be used as identifiers.
-            gcSorted = "[" & e.SortExpression & "]"
             ViewState("SortExpr") = "[" & e.SortExpression & "]"
-            ViewState("SortExpression") = gcSorted
+            ViewState("SortExpression") = "[" & e.SortExpression & "]"
 
             ' Every sort click flips the direction, even when a different column is chosen.
             If GridViewSortDirection = SortDirection.Ascending Then
@@ -260,17 +258,13 @@ Partial Class eLeaveChecking
                 vOfficerName2 = ""
                 vOfficerEmail2 = ""
 
-                Dim vParameter As String
-                vParameter = Trim(cmbHRStatus.SelectedItem.Text.ToUpper & "")
                 ' Mails go out only for the DISPUTE status, matched on the displayed item text in
                 ' upper case, not on its value.
-                If vParameter = "DISPUTE" Then
-                    Dim LStr As String
-                    LStr = "EXEC [sp_SendPanelToEmail] ?, 0"
+                If Trim(cmbHRStatus.SelectedItem.Text.ToUpper & "") = "DISPUTE" Then
                     Dim eRecordset = New ADODB.Recordset
                     Dim cmdSend As New ADODB.Command
                     cmdSend.ActiveConnection = dbConn
-                    cmdSend.CommandText = LStr
+                    cmdSend.CommandText = "EXEC [sp_SendPanelToEmail] ?, 0"
                     cmdSend.Parameters.Append(cmdSend.CreateParameter("@pRowID", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Session("intLeaveHID") & "")))
                     eRecordset = cmdSend.Execute()
                     If eRecordset.EOF = False Then
