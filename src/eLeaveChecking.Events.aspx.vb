@@ -241,18 +241,18 @@ Partial Class eLeaveChecking
     Protected Sub btnProceed_Click(sender As Object, e As EventArgs) Handles btnProceed.Click
         Try
             If UpdateRecord() Then
-                Dim vToMail As String
-                Dim vName As String
+                Dim vEmpName As String
+                Dim vEmpEmail As String
                 Dim vSubject As String
                 Dim vSendTo As String
                 Dim vOfficerName As String
                 Dim vOfficerName2 As String
                 Dim vOfficerEmail As String
                 Dim vOfficerEmail2 As String
-                vName = ""
+                vEmpEmail = ""
                 vSubject = ""
                 vSendTo = ""
-                vToMail = ""
+                vEmpName = ""
                 vOfficerName = ""
                 vOfficerEmail = ""
                 vOfficerName2 = ""
@@ -269,19 +269,19 @@ Partial Class eLeaveChecking
                     eRecordset = cmdSend.Execute()
                     If eRecordset.EOF = False Then
                         LoadGridViews()
-                        ' As the code stands, vToMail holds the employee field used in the
-                        ' greeting and subject, and vName holds the e-mail address.
-                        vToMail = Trim(eRecordset.Fields("Employee").Value)
-                        vName = Trim(eRecordset.Fields("EmailAdd").Value)
+                        ' As the code stands, vEmpName holds the employee field used in the
+                        ' greeting and subject, and vEmpEmail holds the e-mail address.
+                        vEmpName = Trim(eRecordset.Fields("Employee").Value)
+                        vEmpEmail = Trim(eRecordset.Fields("EmailAdd").Value)
                         vOfficerName = GetOfficerName(eRecordset.Fields("Officer").Value)
                         vOfficerName2 = GetOfficerName(eRecordset.Fields("Officer2").Value)
                         vOfficerEmail = eRecordset.Fields("OfficerEmail").Value
                         vOfficerEmail2 = eRecordset.Fields("OfficerEmail2").Value
 
-                        vSubject = "APPLICATION STATUS OF " & vToMail
-                        lblAddress.Text = "Dear " & vToMail & ","
+                        vSubject = "APPLICATION STATUS OF " & vEmpName
+                        lblAddress.Text = "Dear " & vEmpName & ","
                         lblBody.Text = "Your leave application has been tagged as <span style='font-family: Calibri; font-size: 11pt; font-weight:bold'>" & Trim(cmbHRStatus.SelectedItem.Text.ToUpper) & "</span> by HRDAO. Details are as follows:"
-                        vSendTo = vName
+                        vSendTo = vEmpEmail
                         ' The extra paragraph appears only when the third status item is selected.
                         ' Otherwise it is blanked.
                         lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please submit the lacking requirements to your Immediate Officer.", "")
@@ -291,7 +291,7 @@ Partial Class eLeaveChecking
                         ' moving this above the employee's MailMessenger call would send the
                         ' officer wording to the employee.
                         lblSecondParagraph.Text = IIf(cmbHRStatus.SelectedIndex = 2, "To close this ticket, please communicate compliance or action to HRDAO thru email at <a href='mailto:hrd@hr-office.example'>hrd@hr-office.example</a>.", "")
-                        lblBody.Text = "The leave application of " & vToMail & " has been tagged as <span style='font-family: Calibri; font-size: 11pt; font-weight:bold'>" & Trim(cmbHRStatus.SelectedItem.Text.ToUpper) & "</span> by HRDAO. Details are as follows:"
+                        lblBody.Text = "The leave application of " & vEmpName & " has been tagged as <span style='font-family: Calibri; font-size: 11pt; font-weight:bold'>" & Trim(cmbHRStatus.SelectedItem.Text.ToUpper) & "</span> by HRDAO. Details are as follows:"
 
 
                         ' An officer is mailed only when both a name and an address exist.
