@@ -16,13 +16,13 @@ Partial Public Class eLeaveChecking
     ''' </summary>
     Protected Sub grdLeave_SelectedIndexChanged(sender As Object, e As EventArgs) Handles grdLeave.SelectedIndexChanged
         Try
-            Dim CB As System.Web.UI.WebControls.GridViewRow = grdLeave.Rows(grdLeave.SelectedRow.RowIndex)
-            Session("intLeaveHID") = Trim(CB.Cells(gRowID).Text) & ""
-            Session("EmpBiocode") = Trim(CB.Cells(gBiocode).Text) & ""
-            Session("EmpCode") = Trim(CB.Cells(gEmpCode).Text) & ""
-            Session("DateFiled") = Trim(CB.Cells(gDateFiled).Text) & ""
-            Session("HRStatus") = Trim(CB.Cells(gHRStatus).Text) & ""
-            Session("HRStatusCode") = Trim(CB.Cells(gHRStatusCode).Text) & ""
+            Dim row As System.Web.UI.WebControls.GridViewRow = grdLeave.Rows(grdLeave.SelectedRow.RowIndex)
+            Session("intLeaveHID") = Trim(row.Cells(gRowID).Text) & ""
+            Session("EmpBiocode") = Trim(row.Cells(gBiocode).Text) & ""
+            Session("EmpCode") = Trim(row.Cells(gEmpCode).Text) & ""
+            Session("DateFiled") = Trim(row.Cells(gDateFiled).Text) & ""
+            Session("HRStatus") = Trim(row.Cells(gHRStatus).Text) & ""
+            Session("HRStatusCode") = Trim(row.Cells(gHRStatusCode).Text) & ""
 
             Dim SQL As String
             Dim rs As ADODB.Recordset
