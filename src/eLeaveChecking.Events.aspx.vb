@@ -336,7 +336,7 @@ Partial Class eLeaveChecking
     Protected Function GetOfficerName(ByVal Officer As String) As String
         Dim OfficerName As String = ""
         If Officer <> String.Empty Then
-            Dim strStagingPath As String = Nothing
+            Dim strOfficerName As String = Nothing
 
             Dim eRecordset = New ADODB.Recordset
             Dim cmdInfo As New ADODB.Command
@@ -348,9 +348,9 @@ Partial Class eLeaveChecking
                 eRecordset.Close()
                 Return ""
             Else
-                strStagingPath = eRecordset.Fields("EmpName").Value
+                strOfficerName = eRecordset.Fields("EmpName").Value
                 eRecordset.Close()
-                Return strStagingPath
+                Return strOfficerName
             End If
         End If
         Return OfficerName
