@@ -363,14 +363,14 @@ Partial Class eLeaveChecking
             LeaveTypesUsingTime.Add("SICK LEAVE")
 
             Dim drResult As ADODB.Recordset
-            Dim strEmployee As String
+            Dim strWorkDay As String
 
             drResult = dbConn.Execute("EXEC sp_Display_WorkDays '" & Replace(Session("DepotCode") & "", "'", "''") & "' , '" & Replace(Session("Biocode") & "", "'", "''") & "'")
             ' GetRows returns a two-dimensional array. For Each walks every element, so every
             ' field of every record is added. With no rows there are no work days.
             If Not drResult.EOF Then
-                For Each strEmployee In drResult.GetRows()
-                    WorkDays.Add(Trim(strEmployee))
+                For Each strWorkDay In drResult.GetRows()
+                    WorkDays.Add(Trim(strWorkDay))
                 Next
             End If
             drResult.Close()
