@@ -80,7 +80,7 @@ Partial Class eLeaveChecking
         Try
             Dim BioCode As String
             Dim row As DataRow
-            Dim DataSet As DataTable
+            Dim dtFiles As DataTable
             Dim gvDisplayDetails As GridView
             Dim rowDisplayDetails As GridViewRow
             gvDisplayDetails = sender
@@ -115,9 +115,9 @@ Partial Class eLeaveChecking
                 .Fill(dt)
             End With
 
-            DataSet = New DataTable
+            dtFiles = New DataTable
 
-            With DataSet.Columns
+            With dtFiles.Columns
                 .Add(New DataColumn("FileName", GetType(String)))
                 .Add(New DataColumn("Size", GetType(String)))
                 .Add(New DataColumn("RowID", GetType(Integer)))
@@ -130,19 +130,19 @@ Partial Class eLeaveChecking
             ' and biocode as its first four columns, in that order.
             For i As Integer = 0 To dt.Rows.Count - 1
                 With dt.Rows
-                    row = DataSet.NewRow
+                    row = dtFiles.NewRow
                     row("FileName") = .Item(i).ItemArray(0)
                     row("Size") = .Item(i).ItemArray(1)
                     row("RowID") = .Item(i).ItemArray(2)
                     row("Biocode") = .Item(i).ItemArray(3)
                     row("RowIndex") = RowIndex
                     row("LeaveDate") = LeaveDate
-                    DataSet.Rows.Add(row)
+                    dtFiles.Rows.Add(row)
                 End With
             Next
             With gvDisplayDetails
                 .DataSource = Nothing
-                .DataSource = DataSet
+                .DataSource = dtFiles
                 .DataBind()
             End With
         Catch ex As Exception
