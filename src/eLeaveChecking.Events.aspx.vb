@@ -412,7 +412,7 @@ Partial Class eLeaveChecking
             ' and the next port is tried. With "587;;25", 587 is tried, then 25 only if 587 fails.
             ' If every port fails, no mail is sent and nothing is thrown to the caller.
             For i = 0 To UBound(MailsPorts)
-                vMailPort = MailsPorts(i).ToString
+                vMailPort = MailsPorts(i)
                 If Trim(vMailPort) <> "" Then
                     Try
                         ' Val turns a non-numeric entry into 0.
