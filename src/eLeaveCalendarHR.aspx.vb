@@ -595,7 +595,7 @@ Partial Public Class eLeaveCalendarHR
         Return randomColor
     End Function
 
-    Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles btnGo.Click
+    Protected Sub btnGo_Click(sender As Object, e As EventArgs) Handles btnGo.Click
 
         Try
             System.Threading.Thread.Sleep(1500)
