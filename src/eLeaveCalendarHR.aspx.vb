@@ -421,32 +421,32 @@ Partial Public Class eLeaveCalendarHR
         Return color
     End Function
     Private Sub InitLeaveFilters()
-        Dim rsComp As ADODB.Recordset
-        Dim chkComp As CheckBox
+        Dim rsLeave As ADODB.Recordset
+        Dim chkLeave As CheckBox
 
 
-        rsComp = dbConn.Execute("SELECT LeaveCode,LeaveDesc FROM Leave ORDER BY LeaveDesc")
+        rsLeave = dbConn.Execute("SELECT LeaveCode,LeaveDesc FROM Leave ORDER BY LeaveDesc")
 
-        If Not rsComp.EOF Then
-            Do While rsComp.EOF = False
+        If Not rsLeave.EOF Then
+            Do While rsLeave.EOF = False
 
-                chkComp = New CheckBox
-                chkComp.Style.Add("display", "inline-block")
-                chkComp.Style.Add("vertical-align", "middle")
-                chkComp.CssClass = "checkbox"
-                chkComp.ID = "chk" & Trim(rsComp.Fields("LeaveCode").Value)
+                chkLeave = New CheckBox
+                chkLeave.Style.Add("display", "inline-block")
+                chkLeave.Style.Add("vertical-align", "middle")
+                chkLeave.CssClass = "checkbox"
+                chkLeave.ID = "chk" & Trim(rsLeave.Fields("LeaveCode").Value)
 
                 If Not IsPostBack Then
-                    chkComp.Checked = True 'Always Select
+                    chkLeave.Checked = True 'Always Select
                 End If
 
-                divLeave.Controls.Add(chkComp)
-                divLeave.Controls.Add(New LiteralControl("<span>" & Trim(rsComp.Fields("LeaveDesc").Value) & "</span><br />"))
+                divLeave.Controls.Add(chkLeave)
+                divLeave.Controls.Add(New LiteralControl("<span>" & Trim(rsLeave.Fields("LeaveDesc").Value) & "</span><br />"))
 
 
-                rsComp.MoveNext()
+                rsLeave.MoveNext()
             Loop
-            rsComp.Close()
+            rsLeave.Close()
 
 
         Else
