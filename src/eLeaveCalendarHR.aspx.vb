@@ -388,12 +388,12 @@ Partial Public Class eLeaveCalendarHR
 
 
     End Function
-    Private Function GenerateColors(x As Integer) As String
+    Private Function GenerateColors(colorIndex As Integer) As String
 
         Dim returncolor As String = Nothing
         Dim color As String
-        If x < 10 Then
-            Select Case x
+        If colorIndex < 10 Then
+            Select Case colorIndex
                 Case 1
                     returncolor = "#0073e6-#ffffff"
                 Case 2
