@@ -391,7 +391,6 @@ Partial Public Class eLeaveCalendarHR
     Private Function GenerateColors(colorIndex As Integer) As String
 
         Dim returncolor As String = Nothing
-        Dim color As String
         If colorIndex < 10 Then
             Select Case colorIndex
                 Case 1
@@ -416,9 +415,7 @@ Partial Public Class eLeaveCalendarHR
         Else
             returncolor = "#d9d9d9-#000000"
         End If
-        color = returncolor
-
-        Return color
+        Return returncolor
     End Function
     Private Sub InitLeaveFilters()
         Dim rsLeave As ADODB.Recordset
@@ -459,7 +456,7 @@ Partial Public Class eLeaveCalendarHR
         Dim rsComp As ADODB.Recordset
         Dim intLoop As Integer
         Dim chkComp As CheckBox
-        Dim color(), gencolor As String
+        Dim color() As String
 
         Dim pnlbox As Panel
 
@@ -474,8 +471,7 @@ Partial Public Class eLeaveCalendarHR
             intLoop = 1
             Do While rsComp.EOF = False
 
-                gencolor = GenerateColors(intLoop)
-                color = gencolor.Split("-")
+                color = GenerateColors(intLoop).Split("-")
 
                 pnlbox = New Panel
                 pnlbox.CssClass = "box-legend"
