@@ -586,9 +586,7 @@ Partial Public Class eLeaveCalendarHR
 
     Private Function GenerateRandomColor() As System.Drawing.Color
         Dim randomGen As New Random()
-        Dim randomColor As System.Drawing.Color = System.Drawing.Color.FromArgb(randomGen.[Next](0, 256), randomGen.[Next](0, 256), randomGen.[Next](0, 256))
-
-        Return randomColor
+        Return System.Drawing.Color.FromArgb(randomGen.Next(0, 256), randomGen.Next(0, 256), randomGen.Next(0, 256))
     End Function
 
     Protected Sub btnGo_Click(sender As Object, e As EventArgs) Handles btnGo.Click
