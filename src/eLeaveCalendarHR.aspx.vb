@@ -511,9 +511,7 @@ Partial Public Class eLeaveCalendarHR
             Dim strSQL As String
             Dim cs As ClientScriptManager
             Dim dataCal As String
-            Dim counterrow As Integer
             Dim foundrows() As DataRow
-            Dim blnHasrecords As Boolean
 
             SelectedCompCode = New ArrayList
             For Each chk As CheckBox In Me.divLegend.Controls.OfType(Of CheckBox)()
@@ -541,8 +539,6 @@ Partial Public Class eLeaveCalendarHR
             'register javascript
             cs = Page.ClientScript
             dataCal = ""
-            counterrow = 1
-            blnHasrecords = False
             foundrows = Nothing
             If Not rsData.EOF Then
                 dataCal = ""
