@@ -516,13 +516,13 @@ Partial Public Class eLeaveCalendarHR
             SelectedCompCode = New ArrayList
             For Each chk As CheckBox In Me.divLegend.Controls.OfType(Of CheckBox)()
                 If chk.Checked Then
-                    SelectedCompCode.Add(chk.ID.ToString().Substring(3, chk.ID.Length - 3))
+                    SelectedCompCode.Add(chk.ID.Substring(3, chk.ID.Length - 3))
                 End If
             Next
 
             For Each chk As CheckBox In Me.divLeave.Controls.OfType(Of CheckBox)()
                 If chk.Checked Then
-                    SelectedLeaves.Add(chk.ID.ToString().Substring(3, chk.ID.Length - 3))
+                    SelectedLeaves.Add(chk.ID.Substring(3, chk.ID.Length - 3))
                 End If
             Next
 
