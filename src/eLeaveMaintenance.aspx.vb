@@ -811,7 +811,7 @@ Public Class eLeaveMaintenance
                     Loop
                     cbVLAllowed.Checked = dvVL.Visible : cbSLAllowed.Checked = dvSL.Visible : cbMLAllowed.Checked = dvML.Visible : cbPLAllowed.Checked = dvPL.Visible : cbMCWAllowed.Checked = dvMCW.Visible
 
-                    ClientScript.RegisterStartupScript(Me.[GetType](), "modDetailsFiledLeave", "<script> $('#modUpdateRecord').modal('show');</script>")
+                    ClientScript.RegisterStartupScript(Me.GetType(), "modDetailsFiledLeave", "<script> $('#modUpdateRecord').modal('show');</script>")
 
                 End With
             End If
@@ -915,7 +915,7 @@ Public Class eLeaveMaintenance
     End Sub
 
     Private Sub cmdResetSL_Click(sender As Object, e As EventArgs) Handles cmdResetSL.Click
-        ClientScript.RegisterStartupScript(Me.[GetType](), "ShowErrMsg", "<script> $('#modConfirmation').modal('show');</script>")
+        ClientScript.RegisterStartupScript(Me.GetType(), "ShowErrMsg", "<script> $('#modConfirmation').modal('show');</script>")
     End Sub
     Private Sub lnkResetSL_Click(sender As Object, e As EventArgs) Handles lnkResetSL.Click
         Try
@@ -962,7 +962,7 @@ Public Class eLeaveMaintenance
 
     Private Sub cbSPLAllowed_CheckedChanged(sender As Object, e As EventArgs) Handles cbSPLAllowed.CheckedChanged
         txtSPL.Text = IIf(cbSPLAllowed.Checked, 7, 7)
-        ClientScript.RegisterStartupScript(Me.[GetType](), "modDetailsFiledLeave", "<script> $('#modUpdateRecord').modal('show');</script>")
+        ClientScript.RegisterStartupScript(Me.GetType(), "modDetailsFiledLeave", "<script> $('#modUpdateRecord').modal('show');</script>")
     End Sub
 
 End Class
