@@ -629,7 +629,7 @@ Public Class eLeaveMaintenance
             With mcommMaintenanceUpdate
                 .ActiveConnection = dbConn
                 .CommandText = "sp_Maintenance_Update"
-                .CommandType = 4
+                .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .Parameters.Append(.CreateParameter("@pRowID", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pEMLL", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50))
                 .Parameters.Append(.CreateParameter("@pCutOff", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50))
@@ -639,7 +639,7 @@ Public Class eLeaveMaintenance
             With mcommLeaveBalInsert
                 .ActiveConnection = dbConn
                 .CommandText = "sp_BO_Employees_Insert_LeaveBal"
-                .CommandType = 4
+                .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .Parameters.Append(.CreateParameter("@pempcode", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 10))
                 .Parameters.Append(.CreateParameter("@pVL", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0))
                 .Parameters.Append(.CreateParameter("@pSL", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0))
@@ -663,7 +663,7 @@ Public Class eLeaveMaintenance
             With mcommLogsInsert
                 .ActiveConnection = dbConn
                 .CommandText = "sp_eLeave_Logs_Insert"
-                .CommandType = 4
+                .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .Parameters.Append(.CreateParameter("@pLogActivity", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50))
                 .Parameters.Append(.CreateParameter("@pBioCode", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 5))
                 .Parameters.Append(.CreateParameter("@pLogDesc", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 100))
@@ -925,7 +925,7 @@ Public Class eLeaveMaintenance
             With mcommResetSL
                 .ActiveConnection = dbConn
                 .CommandText = "sp_ResetSL_Credits"
-                .CommandType = 4
+                .CommandType = ADODB.CommandTypeEnum.adCmdStoredProc
                 .Parameters.Append(.CreateParameter("@pHRDBiocode", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 5))
                 .Parameters.Append(.CreateParameter("@pBiocode", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 5))
                 .Parameters.Append(.CreateParameter("@pErrMsg", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamOutput, 300))
