@@ -486,7 +486,7 @@ Public Class eLeaveMaintenance
                 fld.HeaderStyle.Font.Name = "Calibri"
                 fld.HeaderStyle.Font.Size = 10
 
-                If numCtr = 3 Then
+                If numCtr = gFullName Then
                     fld.HeaderStyle.CssClass = "tcell-left"
                 Else
                     fld.HeaderStyle.CssClass = "tcell-center"
