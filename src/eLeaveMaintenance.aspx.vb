@@ -473,7 +473,6 @@ Public Class eLeaveMaintenance
             End If
 
             Dim fld As System.Web.UI.WebControls.BoundField = New System.Web.UI.WebControls.BoundField
-            Dim lcolCheck As System.Web.UI.WebControls.CheckBoxField = New System.Web.UI.WebControls.CheckBoxField
             grdLeave.Attributes.Add("style", "word-break:keep-all;word-wrap:normal")
 
             Dim numCtr As Integer
