@@ -511,7 +511,7 @@ Public Class RepLeaveBalances
             Dim dbTest As ADODB.Recordset
             Dim oConn As SqlClient.SqlConnection
             Dim strSQL As String
-            Dim cntr, cntr2 As Integer
+            Dim cntr As Integer
             Dim iCol As BoundField
 
             grdList.DataSource = Nothing
