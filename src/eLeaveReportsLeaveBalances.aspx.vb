@@ -521,14 +521,14 @@ Public Class RepLeaveBalances
 
             strSQL = "EXEC sp_LeaveBalanceComplete_All @pAsOfDate, @pBioCode, @pCompCode"
 
-            dbTest = ExecuteWithParams("EXEC sp_LeaveBalanceComplete_All ?, ?, ?", txtAsofDate.Text.ToString, Trim(cmbFiledEmployees.SelectedValue), Trim(cmbCompanies.SelectedValue))
+            dbTest = ExecuteWithParams("EXEC sp_LeaveBalanceComplete_All ?, ?, ?", txtAsofDate.Text, Trim(cmbFiledEmployees.SelectedValue), Trim(cmbCompanies.SelectedValue))
 
             If dbTest.EOF = False Then
                 With oCmd
                     .CommandText = strSQL
                     .CommandType = CommandType.Text
                     .Connection = oConn
-                    .Parameters.AddWithValue("@pAsOfDate", txtAsofDate.Text.ToString)
+                    .Parameters.AddWithValue("@pAsOfDate", txtAsofDate.Text)
                     .Parameters.AddWithValue("@pBioCode", Trim(cmbFiledEmployees.SelectedValue))
                     .Parameters.AddWithValue("@pCompCode", Trim(cmbCompanies.SelectedValue))
                 End With
