@@ -574,7 +574,7 @@ Public Class RepLeaveBalances
             grdList.PageSize = Convert.ToInt32(drpPageSize.SelectedValue)
             grdList.DataBind()
 
-            If dbTest.State = 1 Then dbTest.Close() : dbTest = Nothing
+            If dbTest.State = ADODB.ObjectStateEnum.adStateOpen Then dbTest.Close() : dbTest = Nothing
 
             If grdList.Rows.Count > 0 Then cmdDownload.Visible = True Else cmdDownload.Visible = False
 
