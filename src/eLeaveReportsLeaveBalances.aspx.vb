@@ -649,7 +649,7 @@ Public Class RepLeaveBalances
             Response.Write(style)
             Response.Output.Write(sw.ToString())
             Response.Flush()
-            Response.[End]()
+            Response.End()
         End Using
 
 
