@@ -437,8 +437,6 @@ Partial Class RepLeaveHistory
             ' Nothing here.
             Dim SortExpression As String = ViewState("SortExpr").ToString
             Dim sSQL As String
-            Dim dt As New DataTable
-            Dim adapter As New OleDbDataAdapter
 
             ' CDate parses the text with the server's current culture, and the date is passed on
             ' as month-first text. Unparseable text throws and ends in the error popup. cmdFilters
