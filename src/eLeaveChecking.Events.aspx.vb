@@ -269,8 +269,6 @@ Partial Class eLeaveChecking
                     eRecordset = cmdSend.Execute()
                     If eRecordset.EOF = False Then
                         LoadGridViews()
-                        ' As the code stands, vEmpName holds the employee field used in the
-                        ' greeting and subject, and vEmpEmail holds the e-mail address.
                         vEmpName = Trim(eRecordset.Fields("Employee").Value)
                         vEmpEmail = Trim(eRecordset.Fields("EmailAdd").Value)
                         vOfficerName = GetOfficerName(eRecordset.Fields("Officer").Value)

@@ -176,9 +176,8 @@ Partial Class eLeaveChecking
     End Sub
     Private Sub LoadData()
         Try
-            ' A State of 1 means the connection is open. The grid loads only on the first request,
-            ' and only if SQLServerConnect succeeded.
-            If dbConn.State = 1 Then
+            ' The grid loads only on the first request, and only if SQLServerConnect succeeded.
+            If dbConn.State = ADODB.ObjectStateEnum.adStateOpen Then
                 If IsPostBack = False Then
                     LoadGrid()
                 End If
