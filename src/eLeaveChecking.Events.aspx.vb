@@ -18,14 +18,14 @@ Partial Class eLeaveChecking
                 row.Cells.Item(AtchUploaddate).Visible = False
                 row.Cells.Item(AtchRowID).Visible = False
                 row.Cells.Item(AtchFrom).Visible = False
-                row.Cells.Item(AtchTo).Visible = False
+                row.Cells.Item(7).Visible = False
                 row.Cells.Item(AtchRowIndex).Visible = False
             End If
             If (row.RowType = DataControlRowType.DataRow) Then
                 ' Path is js/UploadFiles/<cell 1>/<cell 7 as a date in Session dtFormat>/<cell 3>.
                 ' The trailing "return false" stops the click from posting back. A cell 7 that
                 ' CDate cannot parse sends this row to CatchErrors.
-                row.Cells.Item(AtchView).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(row.Cells.Item(AtchBiocode).Text) & "" & "" & "/" & CDate(e.Row.Cells.Item(AtchTo).Text).ToString(Session("dtFormat")) & "/" & Trim(row.Cells.Item(AtchFileName).Text) & "');return false")
+                row.Cells.Item(AtchView).Attributes.Add("onClick", "SaveToDisk('js/UploadFiles/" & Trim(row.Cells.Item(AtchBiocode).Text) & "" & "" & "/" & CDate(e.Row.Cells.Item(7).Text).ToString(Session("dtFormat")) & "/" & Trim(row.Cells.Item(AtchFileName).Text) & "');return false")
             End If
         Catch ex As Exception
             CatchErrors()
