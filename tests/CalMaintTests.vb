@@ -14,8 +14,8 @@ Public Class CalMaintTests
     End Sub
 
     Private Shared Sub AddLeave(empCode As String, leaveCode As String, dateFrom As Date, dateTo As Date)
-        Db.Scalar("INSERT INTO LeaveH (EmpCode, LeaveCode, LeaveDateFrom, LeaveDateTo, DaysDeductible, DateFiled)
-                   VALUES (@p1, @p2, @p3, @p4, 1, @p3 - interval '5 days')", empCode, leaveCode, dateFrom, dateTo)
+        Db.Scalar("INSERT INTO LeaveH (EmpCode, LeaveCode, LeaveDateFrom, LeaveDateTo, LeaveConsumed, DateFiled)
+                   VALUES (@p1, @p2, @p3, @p4, @p4::date - @p3::date + 1, @p3 - interval '5 days')", empCode, leaveCode, dateFrom, dateTo)
     End Sub
 
     Private Shared Function HR() As Browser
@@ -95,7 +95,7 @@ Public Class CalMaintTests
         Assert.Contains("Calmaint, Carl T", b.Html)
         Assert.Contains("Vacation Leave", b.Html)
         Assert.Contains("February 06, 2023", b.Html)   ' date from
-        Assert.Contains("February 08, 2023", b.Html)   ' date to
+        Assert.Matches("February 08, 2023</td><td[^>]*>&nbsp;</td><td[^>]*>3\.000</td>", b.Html)   ' date to, its AM/PM, days
         Assert.Equal(1L, Db.Scalar("SELECT count(*) FROM eLeave_Logs WHERE LogActivity = 'Download Files' AND BioCode = '10001' AND LogDate >= @p1", t0))
     End Sub
 

@@ -18,10 +18,10 @@ Public Class ReportTests
                                 Optional chargeToVL As Boolean = False, Optional status2 As String = "Pending")
         Db.Scalar("WITH h AS (INSERT INTO LeaveH (EmpCode, LeaveCode, LeaveDateFrom, LeaveDateTo, LeaveConsumed, DaysDeductible,
                                                  Officer, EmpRemarks, DateFiled, Status, Status2, Cancelled, ChargeToVL)
-                              VALUES ('RPT01', @p1, @p2, @p3, @p3::date - @p2::date + 1, @p3::date - @p2::date + 1,
+                              VALUES ('RPT01', @p1, @p2, @p3, @p3::date - @p2::date + 1, 0,
                                       '10003', @p4, @p5, @p6, @p9, @p7, @p8) RETURNING RowID, LeaveCode, LeaveDateFrom, LeaveDateTo)
                    INSERT INTO LeaveD (LeaveHID, EmpCode, BioCode, LeaveCode, LeaveDate, Deduct, PerDayConsumed, Reason)
-                   SELECT RowID, 'RPT01', '98101', LeaveCode, d, 1, 1, 'Report test'
+                   SELECT RowID, 'RPT01', '98101', LeaveCode, d, 0, 1, 'Report test'
                    FROM h, generate_series(LeaveDateFrom, LeaveDateTo, interval '1 day') d",
                   code, dateFrom, dateTo, remarks, filed, status, cancelled, chargeToVL, status2)
     End Sub

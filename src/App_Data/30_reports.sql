@@ -82,7 +82,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 -- Leave balances as of a date: per employee (pBioCode) or company (pCompCode; '' or 'ALL' = all), for each
--- leave type its credits (LeaveBal), the days used (deductions of approved, not cancelled leave days from
+-- leave type its credits (LeaveBal), the days used (days charged to credits of approved, not cancelled leave days from
 -- 1 January of the as-of year up to the as-of date; a leave charged to VL counts as VL) and what remains.
 -- pAsOfDate is the user's text ('01/31/2026', 'January 31, 2026'); empty or not a date gives no rows.
 CREATE FUNCTION sp_LeaveBalanceComplete_All(pAsOfDate varchar, pBioCode varchar DEFAULT '', pCompCode varchar DEFAULT '')
@@ -105,7 +105,7 @@ BEGIN
   END;
   RETURN QUERY
   WITH used AS (
-    SELECT h.EmpCode AS emp, CASE WHEN h.ChargeToVL THEN 'VL' ELSE d.LeaveCode END AS code, sum(d.Deduct) AS days
+    SELECT h.EmpCode AS emp, CASE WHEN h.ChargeToVL THEN 'VL' ELSE d.LeaveCode END AS code, sum(d.PerDayConsumed) AS days
     FROM LeaveD d JOIN LeaveH h ON h.RowID = d.LeaveHID
     WHERE h.Status = 'Approved' AND h.Status2 <> 'Disapproved' AND NOT h.Cancelled
       AND d.LeaveDate::date BETWEEN date_trunc('year', asof)::date AND asof

@@ -34,7 +34,7 @@ RETURNS TABLE ("Company" varchar, "Biocode" varchar, "Employee Name" varchar, "D
 LANGUAGE sql STABLE AS $$
   SELECT c.CompName, e.BioCode, (e.EmpLName || ', ' || e.EmpFName || ' ' || e.EmpMName)::varchar, e.DepotCode, e.Position,
          h.RowID, h.DateFiled, l.LeaveDesc, h.LeaveDateFrom, coalesce(h.AMPMFrom, ''), h.LeaveDateTo, coalesce(h.AMPMTo, ''),
-         h.DaysDeductible, h.Status, h.Status2, coalesce(h.HRStatus, 'Unchecked'), coalesce(h.EmpRemarks, '')
+         CASE WHEN h.LeaveConsumed > 0 THEN h.LeaveConsumed ELSE h.DaysDeductible END, h.Status, h.Status2, coalesce(h.HRStatus, 'Unchecked'), coalesce(h.EmpRemarks, '')
   FROM LeaveH h JOIN hr.Employees e ON e.EmpCode = h.EmpCode JOIN Leave l ON l.LeaveCode = h.LeaveCode
        LEFT JOIN hr.Companies c ON c.CompCode = e.CompCode
   WHERE calmaint_leave_shown(h) AND h.LeaveDateFrom < pDateTo + 1 AND h.LeaveDateTo >= pDateFrom
